@@ -232,6 +232,17 @@ Partial Public Class SYRILIAInfo
 #End Region
 
 #Region ":: SYRILIA Public Members"
+    ''' <summary>
+    ''' Connects to the unit at DevicePathName, and connects again whenever it comes back.
+    ''' </summary>
+    Public Sub New(ByVal DevicePathName As String)
+        InitializeComponent()
+        MyMutex = New System.Threading.Mutex()
+        _DevicePathName = DevicePathName
+        _AutoConnect = True
+        _isConnected = Connect(DevicePathName)
+    End Sub
+
     Public Sub Terminate()
         ' The connection is closed before the mutex is dropped and the base class is terminated.
         CloseConnection()
@@ -243,7 +254,7 @@ Partial Public Class SYRILIAInfo
         MyBase.Terminate()
     End Sub
 
-    Private Sub SYRILIAInfo_OnDeviceAttached(ByVal Sender As Object, ByVal Device As String)
+    Private Sub SYRILIAInfo_OnDeviceAttached(ByVal Sender As Object, ByVal Device As String) Handles MyBase.OnDeviceAttached
         If _AutoConnect = True AndAlso _isConnected = False Then
             ' Reconnection uses the stored _DevicePathName, not the Device argument. It happens
             ' only when auto-connect is on and no connection is open.
@@ -252,7 +263,7 @@ Partial Public Class SYRILIAInfo
 
     End Sub
 
-    Private Sub SYRILIAInfo_OnDeviceDisconnected(ByVal Sender As Object, ByVal Device As String)
+    Private Sub SYRILIAInfo_OnDeviceDisconnected(ByVal Sender As Object, ByVal Device As String) Handles MyBase.OnDeviceDisconnected
         ' Only the flag is cleared here. Cached version and video values are cleared by the next
         ' Refresh call, which sees _isConnected False.
         _isConnected = False
