@@ -513,7 +513,7 @@ Public Class FormCapture
         ' resets the buttons when the process ends by itself, for instance when the preview window
         ' is closed.
         If Not btnPlay.Enabled Then
-            If ffProcess.HasExited Then
+            If ffProcess IsNot Nothing AndAlso ffProcess.HasExited Then
                 btnPlay.Enabled = True
                 btnRecord.Enabled = True
                 btnStop.Enabled = False
@@ -522,7 +522,7 @@ Public Class FormCapture
         End If
 
         If Not btnPlay2.Enabled Then
-            If ffProcess2.HasExited Then
+            If ffProcess2 IsNot Nothing AndAlso ffProcess2.HasExited Then
                 btnPlay2.Enabled = True
                 btnRecord2.Enabled = True
                 btnStop2.Enabled = False
