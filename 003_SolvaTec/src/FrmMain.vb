@@ -115,7 +115,7 @@ Public Class FrmMain
     Private Sub UpdateConfig()
         Try
             If SYRILIADeviceInfo IsNot Nothing Then
-                SYRILIADeviceInfo.FluidTechnologyEnabled = cbxPatternEnabled.Checked
+                SYRILIADeviceInfo.FluidTechnologyEnabled = chkTechnologyFluid.Checked
                 SYRILIADeviceInfo.PatternEnabled = cbxPatternEnabled.Checked
                 ' There is no 1080P property; unchecking 720P means the 1080P pattern.
                 SYRILIADeviceInfo.PatternIs720P = rbtnPattern720.Checked
@@ -179,7 +179,7 @@ Public Class FrmMain
         End Try
     End Sub
 
-    Private Sub cbxPatternEnabled_CheckedChanged(sender As Object, e As EventArgs) Handles cbxPatternEnabled.CheckedChanged
+    Private Sub cbxPatternEnabled_CheckedChanged(sender As Object, e As EventArgs) Handles cbxPatternEnabled.CheckedChanged, chkTechnologyFluid.CheckedChanged
         Try
             UpdateConfig()
             If SYRILIADeviceInfo IsNot Nothing Then

@@ -363,7 +363,7 @@ Public Class Info
 
             Dim email As New System.Net.Mail.MailMessage()
 
-            Dim SMTP As New SmtpClient("smtp.gmail.com", 587)
+            Dim SMTP As New SmtpClient(My.Settings.SmtpHost, 587)
 
             SMTP.UseDefaultCredentials = False
             SMTP.Credentials = New System.Net.NetworkCredential("sender@mail.example", "SMTP_PASSWORD_PLACEHOLDER")
@@ -661,7 +661,7 @@ Public Class Info
             Dim url As String = "http://www.google.com/search?q=" + System.Net.WebUtility.UrlEncode(ComputerBrand) + "+" + System.Net.WebUtility.UrlEncode(ComputerModel) + "+drivers+download"
 
             ' On .NET Framework this opens the URL through the shell, in the default browser.
-            Process.Start(url)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & url & """") Else Process.Start(url)
 
 
         Catch ex As Exception
