@@ -1,11 +1,5 @@
 ' Windows implementation of device handle opening: kernel32.dll.
-Public Class FileIO
-
-    Public Const GENERIC_READ As UInt32 = &H80000000UI
-    Public Const GENERIC_WRITE As UInt32 = &H40000000UI
-    Public Const FILE_SHARE_READ As Int32 = 1
-    Public Const FILE_SHARE_WRITE As Int32 = 2
-    Public Const OPEN_EXISTING As Int32 = 3
+Partial Public Class FileIO
 
     <DllImport("kernel32.dll", EntryPoint:="CreateFile", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function CreateFileNative(ByVal lpFileName As String, ByVal dwDesiredAccess As UInt32, ByVal dwShareMode As Int32, ByVal lpSecurityAttributes As IntPtr, ByVal dwCreationDisposition As Int32, ByVal dwFlagsAndAttributes As Int32, ByVal hTemplateFile As IntPtr) As SafeFileHandle

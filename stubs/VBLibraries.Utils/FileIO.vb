@@ -2,13 +2,7 @@
 ' handle that Mono's FileStream accepts. A read/write handle is backed by a report file to which
 ' the caller's FileStream writes its output reports; the unit answers them in
 ' Hid.GetInputReportViaControlTransfer. Any other path gives an invalid handle.
-Public Class FileIO
-    Public Const GENERIC_READ As UInt32 = &H80000000UI
-    Public Const GENERIC_WRITE As UInt32 = &H40000000UI
-    Public Const FILE_SHARE_READ As Int32 = 1
-    Public Const FILE_SHARE_WRITE As Int32 = 2
-    Public Const OPEN_EXISTING As Int32 = 3
-
+Partial Public Class FileIO
     Public Shared Function CreateFile(ByVal lpFileName As String, ByVal dwDesiredAccess As UInt32, ByVal dwShareMode As Int32, ByVal lpSecurityAttributes As IntPtr, ByVal dwCreationDisposition As Int32, ByVal dwFlagsAndAttributes As Int32, ByVal hTemplateFile As Int32) As SafeFileHandle
         Dim unit As SimulatedUnit = SimulatedUnit.Running().Find(Function(u) String.Compare(u.HidPath, lpFileName, True) = 0)
         If unit Is Nothing Then Return New SafeFileHandle(New IntPtr(-1), True)
