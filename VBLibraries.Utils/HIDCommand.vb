@@ -36,6 +36,9 @@ Public Class HIDCommand
     Public Const MAX_SPI_READ As Integer = 59
     Public Const MAX_SPI_WRITE As Integer = 56
     Public Const SPI_SECTOR_SIZE As Integer = 65536
+    ' The video processor's location starts with a header (image length and checksum); Size
+    ' counts the image that follows it.
+    Public Const FPGA_HEADER_SIZE As Integer = 256
 
     Public Enum ErrorCode As Byte
         HID_ACK = 0
@@ -112,7 +115,7 @@ Public Class HIDCommand
 
     Public ReadOnly Property FPGABitStreamInM25P40 As SPIEPROMLocation
         Get
-            Return New SPIEPROMLocation(SPILocationDesc.FPGA, 3, 6, 4 * SPI_SECTOR_SIZE)
+            Return New SPIEPROMLocation(SPILocationDesc.FPGA, 3, 6, 4 * SPI_SECTOR_SIZE - FPGA_HEADER_SIZE)
         End Get
     End Property
 
@@ -131,7 +134,7 @@ Public Class HIDCommand
 
     Public ReadOnly Property FPGABitStreamInM25P80 As SPIEPROMLocation
         Get
-            Return New SPIEPROMLocation(SPILocationDesc.FPGA, 4, 14, 11 * SPI_SECTOR_SIZE)
+            Return New SPIEPROMLocation(SPILocationDesc.FPGA, 4, 14, 11 * SPI_SECTOR_SIZE - FPGA_HEADER_SIZE)
         End Get
     End Property
 

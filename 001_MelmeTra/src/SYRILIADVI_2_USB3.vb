@@ -255,6 +255,8 @@ Public Class SYRILIADVI_2_USB3
 
             If myDeviceDetected Then
                 'Register to receive notifications if the device is attached or removed.
+                ' A connection registers once: the registration of an earlier one ends here.
+                MyDeviceManagement.StopReceivingDeviceNotifications(deviceNotificationHandle)
                 success = MyDeviceManagement.RegisterForDeviceNotifications(myDevicePathName, Handle, _
                                                     hidGuid, deviceNotificationHandle)
 
@@ -428,6 +430,8 @@ Public Class SYRILIADVI_2_USB3
 
             If myDeviceDetected Then
                 'Register to receive notifications if the device is attached or removed.
+                ' A connection registers once: the registration of an earlier one ends here.
+                MyDeviceManagement.StopReceivingDeviceNotifications(deviceNotificationHandle)
                 success = MyDeviceManagement.RegisterForDeviceNotifications(myDevicePathName, Handle, _
                                                     hidGuid, deviceNotificationHandle)
 
@@ -1278,7 +1282,7 @@ Public Class SYRILIADVI_2_USB3
                     ' method returns False.
                     ProgressBar.Value = CType(((ImageLenProcessed * 100) / ImageLen), Integer)
                     Application.DoEvents()
-                Loop While ((BinaryStream.PeekChar <> -1) AndAlso (ImageLenProcessed < SPILocation.Size))
+                Loop While ((BinaryStream.BaseStream.Position < BinaryStream.BaseStream.Length) AndAlso (ImageLenProcessed < SPILocation.Size))
                 ProgressBar.Value = 100
                 Application.DoEvents()
 
@@ -1386,7 +1390,7 @@ Public Class SYRILIADVI_2_USB3
                     If ((ReadLen > 0) AndAlso (ReadData IsNot Nothing) AndAlso (ReadData.Length > 0)) Then
                         ' Only the last chunk can be short. The buffer is trimmed so that
                         ' WriteSPIEEPROM receives exactly the bytes read. The loop then ends
-                        ' because PeekChar returns -1.
+                        ' because the whole file has been read.
                         If (ReadLen <> ReadData.Length) Then
                             ReDim Preserve ReadData(0 To ReadLen - 1)
                         End If
@@ -1412,7 +1416,7 @@ Public Class SYRILIADVI_2_USB3
                     ' written.
                     RaiseEvent OnTaskProgression(Me, CType(((ImageLenProcessed * 100) / ImageLen), Byte))
                     Application.DoEvents()
-                Loop While ((BinaryStream.PeekChar <> -1) AndAlso (ImageLenProcessed < SPILocation.Size))
+                Loop While ((BinaryStream.BaseStream.Position < BinaryStream.BaseStream.Length) AndAlso (ImageLenProcessed < SPILocation.Size))
 
                 RaiseEvent OnTaskProgression(Me, 100)
                 Application.DoEvents()

@@ -64,6 +64,10 @@ Partial Public Class DeviceManagement
             Try
                 target.BeginInvoke(New Action(Sub()
                                                   Try
+                                                      ' Windows sends the message at once: a window that has stopped its notifications since gets none.
+                                                      SyncLock Windows
+                                                          If Not Windows.ContainsValue(window) Then Return
+                                                      End SyncLock
                                                       Dim m As Message = Message.Create(window, &H219, New IntPtr(eventType), broadcast)
                                                       GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, New Object() {m})
                                                   Finally
