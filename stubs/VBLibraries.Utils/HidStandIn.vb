@@ -8,10 +8,11 @@ Partial Public Class Hid
 
     Public Shared Function HidD_GetAttributes(ByVal HidDeviceObject As SafeFileHandle, ByRef Attributes As HIDD_ATTRIBUTES) As Boolean
         Dim connection As HidConnection = HidConnection.Find(HidDeviceObject)
-        If connection Is Nothing OrElse connection.Unit Is Nothing Then Return False
+        Dim unit As SimulatedUnit = If(connection Is Nothing, Nothing, connection.Unit)
+        If unit Is Nothing Then Return False
         Attributes.VendorID = &H2997US
-        Attributes.ProductID = CUShort(connection.Unit.ProductID)
-        Attributes.VersionNumber = CUShort(connection.Unit.FX3Major * 256 + connection.Unit.FX3Minor)
+        Attributes.ProductID = CUShort(unit.ProductID)
+        Attributes.VersionNumber = CUShort(unit.FX3Major * 256 + unit.FX3Minor)
         Return True
     End Function
 
