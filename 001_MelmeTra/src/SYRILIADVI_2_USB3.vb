@@ -564,6 +564,7 @@ Public Class SYRILIADVI_2_USB3
                                 ReDim Preserve ListDeviceFound(DeviceFound)
                                 ListDeviceFound(DeviceFound) = Devices(memberIndex)
                                 DeviceFound += 1
+                                MyHandle.Close()
 
                             Else
                                 'Move on to the next device.
@@ -699,11 +700,12 @@ Public Class SYRILIADVI_2_USB3
 
             'see if the device is in bootmode, if so we are done
             For i As Integer = 0 To usbDevices.Count - 1
-                CyBootFX3 = CType(usbDevices(i), CyUSB.CyFX3Device)
+                CyBootFX3 = TryCast(usbDevices(i), CyUSB.CyFX3Device)
                 If (CyBootFX3 IsNot Nothing) AndAlso _
                     (CyBootFX3.ProductID = &H4720) Then
                     Exit For
                 End If
+                CyBootFX3 = Nothing
             Next
             'If the device is not in bootmode yet, 
             'sleep for a while and check again
@@ -1151,9 +1153,10 @@ Public Class SYRILIADVI_2_USB3
     Public Function UploadVideoProcessorToEEPROM(ByVal Firmware As String, Optional ByVal DeviceName As String = "") As Boolean
         Try
             Dim fi As System.IO.FileInfo = New IO.FileInfo(Firmware)
-            Dim size As Long = fi.Length
-            ' Sectors to erase are the file size rounded up to 64 KiB. A 200,000-byte file gives 3
-            ' whole sectors (196,608 bytes) plus a 3,392-byte remainder, so 4 sectors.
+            ' The image follows the location's 256-byte header, which takes flash space too.
+            Dim size As Long = fi.Length + HIDCommand.FPGA_HEADER_SIZE
+            ' Sectors to erase are that size rounded up to 64 KiB. A 200,000-byte file takes 200,256
+            ' bytes: 3 whole sectors (196,608 bytes) plus a 3,648-byte remainder, so 4 sectors.
             Dim sectorToErase As Integer = CType(size \ 65536, Integer)
             If ((size Mod 65536) > 0) Then
                 sectorToErase += 1
@@ -1330,11 +1333,12 @@ Public Class SYRILIADVI_2_USB3
             BinaryStream = New IO.BinaryReader(File.Open(Filename, IO.FileMode.Open), System.Text.Encoding.Default)
             Dim ReadData(55) As Byte
             Dim ImageLenProcessed As UInt64 = 0
-            ' This check uses the file length only. The 256-byte header offset of the FPGA
-            ' location is not counted.
+            ' This check uses the file length only: the Size of the FPGA location already leaves
+            ' out its 256-byte header.
             If (ImageLen > SPILocation.Size) Then
                 Dim AppError As Boolean = False
                 If (AppError) Then MsgBox("The image file is too big to fit in SPI EEPROM!")
+                BinaryStream.Close()
                 Return False
             End If
             Dim ErrorCode As HIDCommand.ErrorCode
@@ -1366,6 +1370,7 @@ Public Class SYRILIADVI_2_USB3
                     If (ErrorCode <> HIDCommand.ErrorCode.HID_ACK) AndAlso _
                         (ErrorCode <> HIDCommand.ErrorCode.HID_BUSY) Then
                         MessageBoxHIDErrorCode(ErrorCode)
+                        BinaryStream.Close()
                         Return False
                     ElseIf (ErrorCode = HIDCommand.ErrorCode.HID_BUSY) Then
                         Time.Wait(10)

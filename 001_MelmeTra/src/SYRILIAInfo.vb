@@ -249,6 +249,7 @@ Partial Public Class SYRILIAInfo
 
         ' After this, every Refresh method fails at MyMutex.WaitOne, so none may be called once
         ' Terminate has run.
+        MyMutex.Close()
         MyMutex = Nothing
 
         MyBase.Terminate()
@@ -483,7 +484,7 @@ Partial Public Class SYRILIAInfo
                     RaiseEvent OnVersionInfoChanged(Me)
                 End If
             Catch ex As Exception
-
+                RaiseEvent OnError(Me, ex.ToString)
             End Try
         Finally
             MyMutex.ReleaseMutex()
@@ -524,6 +525,7 @@ Partial Public Class SYRILIAInfo
                         _VideoFormatDetected.FrameRate = 0.0F
                         _VideoFormatDetected.Height = 0
                         _VideoFormatDetected.Width = 0
+                        _VideoFormatDetected.Locked = False
                     End If
                     If ConfigChanged = True Then
                         RaiseEvent OnVideoInfoChanged(Me)
@@ -613,8 +615,8 @@ Partial Public Class SYRILIAInfo
                         End While
                         'Successful SPI read, can trust it as valid?
                         FrameRateUncertain = True
-                        ' Without a successful SPI read, FrameRate keeps the value it had before,
-                        ' 0 on a fresh refresh.
+                        ' Without a successful SPI read, the frame-rate register is read below,
+                        ' unless the line-rate check forces 23.98.
                         If Retry_OK = True Then
                             VideoFormatDetected.FrameRate = CSng(FX4VideoFrameRate)
                             FrameRateUncertain = False
@@ -649,8 +651,10 @@ Partial Public Class SYRILIAInfo
 
                 End If
 
-                ErrorCode = GetFrameRateFX3(FrameRate)
-                VideoFormatDetected.FrameRate = CSng(FrameRate / 100.0F)
+                ' The frame-rate register is the fallback when the SPI rate could not be trusted.
+                If FrameRateUncertain AndAlso GetFrameRateFX3(FrameRate) Then
+                    VideoFormatDetected.FrameRate = CSng(FrameRate / 100.0F)
+                End If
 
                 ' Locked is part of the change test here, so a lock change alone raises
                 ' OnVideoInfoChanged.
@@ -667,7 +671,7 @@ Partial Public Class SYRILIAInfo
                     RaiseEvent OnVideoInfoChanged(Me)
                 End If
             Catch ex As Exception
-
+                RaiseEvent OnError(Me, ex.ToString)
             End Try
         Finally
             MyMutex.ReleaseMutex()

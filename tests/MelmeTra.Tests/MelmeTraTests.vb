@@ -230,6 +230,17 @@ Public Class MelmeTraTests
         Done(d)
     End Sub
 
+    ' The header pushes an image that nearly fills a sector into the next one, which is erased too.
+    <Fact>
+    Public Sub VideoProcessorUploadErasesWhereItsHeaderPushesTheImage()
+        Units("UPH flash=M25P40")
+        Dim d = Open("UPH"), first = d.GetDeviceSPILocation(Loc.FPGA).FirstAddressActive
+        d.WriteSPIEEPROM(first + SECTOR, {0})
+        Assert.True(d.UploadVideoProcessorToEEPROM(TempFile("uph", Image(SECTOR - 100))))
+        Assert.Equal(Image(SECTOR - 100), Flash("UPH", first + 256UL, SECTOR - 100))
+        Done(d)
+    End Sub
+
     <Fact>
     Public Sub ProgramSaveAndVerifyALocation()
         Units("SAV")
@@ -252,6 +263,7 @@ Public Class MelmeTraTests
         Dim missing = Path.Combine(Folder, "missing"), big = TempFile("big", Image(257))
         Assert.False(d.SPILocationProgramFromFile(Loc.EDID, missing))
         Assert.False(d.SPILocationProgramFromFile(Loc.EDID, big))
+        IO.File.Open(big, FileMode.Open).Close()
         Assert.True(Flash("REF", location.FirstAddressActive, SECTOR).All(Function(b) b = &HFF))
         Assert.False(d.SPILocationVerifyFromFile(location, bar, missing))
         Assert.False(d.SPILocationVerifyFromFile(location, bar, big))
@@ -391,10 +403,11 @@ Public Class MelmeTraTests
         info.Terminate() : info.Dispose()
     End Sub
 
-    ' From version 3 on, the video processor's line period is read as well.
+    ' From version 3 on, the video processor's line period is read as well: a 1920-wide input
+    ' below 24 Hz is 23.98, whatever the USB controller's rate register holds.
     <Theory>
     <InlineData("2.3", "1280x720@50", "1280x720 50.00 True")>
-    <InlineData("3.0", "1920x1080@23.976", "1920x1080 23.98 True")>
+    <InlineData("3.0", "1920x1080@23.97", "1920x1080 23.98 True")>
     <InlineData("2.3", "none", "0x0 0.00 False")>
     Public Sub RefreshVideoInfoReportsTheInput(fpga As String, input As String, expected As String)
         Units("INFI fpga=" & fpga & " input=" & input)
