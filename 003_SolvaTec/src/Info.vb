@@ -53,6 +53,8 @@ Public Class Info
             Return Returnstr
         Catch ex As Exception
             Return Nothing
+        Finally
+            p.Dispose()
         End Try
 
 
@@ -112,15 +114,15 @@ Public Class Info
             End If
 
             If intr.Contains("System Manufacturer") Then
-                ' Only the last space-separated word is kept; "System Model: Alpha 15" gives "15".
-                ' If several lines match, the last one wins.
-                split = intr.Split(" ")
-                ComputerBrand = split(split.Length - 1)
+                ' The whole value after the colon is kept; "System Model: Alpha 15" gives
+                ' "Alpha 15". If several lines match, the last one wins.
+                split = intr.Split(New Char() {":"c}, 2)
+                ComputerBrand = split(split.Length - 1).Trim()
             End If
 
             If intr.Contains("System Model") Then
-                split = intr.Split(" ")
-                ComputerModel = split(split.Length - 1)
+                split = intr.Split(New Char() {":"c}, 2)
+                ComputerModel = split(split.Length - 1).Trim()
             End If
         Next
 
@@ -366,7 +368,7 @@ Public Class Info
             Dim SMTP As New SmtpClient(My.Settings.SmtpHost, 587)
 
             SMTP.UseDefaultCredentials = False
-            SMTP.Credentials = New System.Net.NetworkCredential("sender@mail.example", "SMTP_PASSWORD_PLACEHOLDER")
+            SMTP.Credentials = New System.Net.NetworkCredential("sender@mail.example", My.Settings.SmtpPassword)
             SMTP.EnableSsl = True
             SMTP.DeliveryMethod = SmtpDeliveryMethod.Network
 
@@ -398,7 +400,7 @@ Public Class Info
     ''' Fills controllers and versions from devcon's driver nodes, one entry per line containing
     ''' "USB 3.0". numOfControllers is added to, not reset, so callers must pass 0. Only the first
     ''' numOfControllers entries are meaningful. On error a message is shown and the ByRef outputs
-    ''' keep their prior values.
+    ''' hold the entries counted before it.
     ''' </summary>
     Private Sub GetUsbControllerNameAndVersion(ByRef controllers() As String, ByRef versions() As String, ByRef numOfControllers As Integer)
         Dim str As String = Nothing
@@ -431,11 +433,11 @@ Public Class Info
                 End If
             Next
 
-            controllers = controller
-            versions = version
-
         Catch ex As Exception
             MsgBox(ex.Message)
+        Finally
+            controllers = controller
+            versions = version
         End Try
 
     End Sub

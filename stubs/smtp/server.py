@@ -1,7 +1,7 @@
 #!/usr/bin/python3
 """Stand-in for the mail server that "Email to SYRILIA" sends through: SMTP on port 587 (or
-$SMTP_PORT) with STARTTLS required and any user name and password accepted, on Debian's
-python3-aiosmtpd. Its certificate (cert.pem, key.pem beside this file) is made on the first run
+$SMTP_PORT) with STARTTLS required and any user name and password accepted (only the password
+$SMTP_PASSWORD, when that is set), on Debian's python3-aiosmtpd. Its certificate (cert.pem, key.pem beside this file) is made on the first run
 and then trusted in Mono's store (cert-sync --user, which keeps only the certificates it is given;
 each one gets its own subject, as Mono's store files them by the subject's hash). Each message received is kept as one .eml
 file in $SMTP_MAILDIR (default /tmp/smtp-standin), headed by the login, sender and recipients."""
@@ -28,7 +28,8 @@ if not os.path.exists(CERT):
 
 def authenticate(server, session, envelope, mechanism, auth_data):
     session.login = auth_data.login.decode()
-    return AuthResult(success=bool(auth_data.login and auth_data.password))
+    password = auth_data.password.decode() if auth_data.password else ""
+    return AuthResult(success=bool(auth_data.login and password) and password == os.environ.get("SMTP_PASSWORD", password))
 
 
 class Keep:

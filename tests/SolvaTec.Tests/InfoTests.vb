@@ -36,18 +36,23 @@ Public Class InfoTests
         Assert.Contains(Boxes, Function(b) b.StartsWith("Notice : In order to have the latest USB 3.0 driver"))
     End Sub
 
+    ' The last controller has no driver, so devcon's report of it is short.
     <Fact> Public Sub ListsEachUsb3ControllerWithItsDriverVersion()
-        Dim sysfs As String = Path.Combine(Work, "sys", "bus", "pci", "devices", "0000:00:14.0")
-        Directory.CreateDirectory(sysfs)
-        File.WriteAllText(Path.Combine(sysfs, "class"), "0x0c0330")
-        File.WriteAllText(Path.Combine(sysfs, "vendor"), "0x8086")
-        File.WriteAllText(Path.Combine(sysfs, "device"), "0xa36d")
+        For Each slot In {"14", "15"}
+            Dim sysfs As String = Path.Combine(Work, "sys", "bus", "pci", "devices", "0000:00:" & slot & ".0")
+            Directory.CreateDirectory(sysfs)
+            File.WriteAllText(Path.Combine(sysfs, "class"), "0x0c0330")
+            File.WriteAllText(Path.Combine(sysfs, "vendor"), "0x8086")
+            File.WriteAllText(Path.Combine(sysfs, "device"), "0xa36d")
+        Next
+        Process.Start("ln", "-sfn " & Work & " " & Path.Combine(Work, "sys", "bus", "pci", "devices", "0000:00:14.0", "driver")).WaitForExit()
         Environment.SetEnvironmentVariable("DEVCON_SYSFS", Path.Combine(Work, "sys"))
         Try
             SetUnits(Unit)
             Dim general As String = Report(GetInfo())
             Assert.Contains("USB 3.0 controller #0=USB 3.0 eXtensible Host Controller" & vbLf, general)
             Assert.Contains("USB 3.0 controller driver version #0=" & File.ReadAllText("/proc/sys/kernel/osrelease").Trim(), general)
+            Assert.DoesNotContain("USB 3.0 controller #1", general)
         Finally
             Environment.SetEnvironmentVariable("DEVCON_SYSFS", Nothing)
         End Try
@@ -68,8 +73,11 @@ Public Class InfoTests
     <Fact> Public Sub EmailSendsTheReportThroughTheConfiguredServer()
         SetUnits(Unit)
         SolvaTec.My.MySettings.Default("SmtpHost") = "localhost"
+        SolvaTec.My.MySettings.Default("SmtpPassword") = "configured password"
         Dim info As SolvaTec.Info = GetInfo()
-        Dim server As Process = Process.Start(New ProcessStartInfo(Path.Combine(Root, "stubs", "smtp", "server.py")) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim start As New ProcessStartInfo(Path.Combine(Root, "stubs", "smtp", "server.py")) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        start.EnvironmentVariables("SMTP_PASSWORD") = "configured password"
+        Dim server As Process = Process.Start(start)
         Try
             Assert.StartsWith("SMTP stand-in on port 587", server.StandardOutput.ReadLine())
             OnUi(Sub() info.btnSend.PerformClick())
@@ -86,12 +94,15 @@ Public Class InfoTests
 
     <Fact> Public Sub FindDriversOpensASearchForTheComputer()
         SetUnits(Unit)
+        File.WriteAllText(Path.Combine(Work, "sys_vendor"), "Dell Inc.")
+        File.WriteAllText(Path.Combine(Work, "product_name"), "Latitude 7490")
+        Environment.SetEnvironmentVariable("SYSTEMINFO_DMI", Work)
         Dim info As SolvaTec.Info = GetInfo()
+        Environment.SetEnvironmentVariable("SYSTEMINFO_DMI", Nothing)
         OnUi(Sub() info.btnFindDrivers.PerformClick())
         Assert.True(WaitFor(Function() File.Exists(Path.Combine(Work, "urls.txt"))))
         Dim url As String = File.ReadAllText(Path.Combine(Work, "urls.txt")).Trim()
-        Assert.StartsWith("http://www.google.com/search?q=", url)
-        Assert.EndsWith("+drivers+download", url)
+        Assert.Equal("http://www.google.com/search?q=Dell+Inc.+Latitude+7490+drivers+download", url)
     End Sub
 
     <Fact> Public Sub CloseClosesTheReportWindow()

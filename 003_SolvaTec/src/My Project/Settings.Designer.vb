@@ -27,6 +27,16 @@ Namespace My
                 Return CType(Me("SmtpHost"),String)
             End Get
         End Property
+        
+        'The password of the account that "Email to SYRILIA" sends as, kept in SolvaTec.exe.config.
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public ReadOnly Property SmtpPassword() As String
+            Get
+                Return CType(Me("SmtpPassword"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
