@@ -354,7 +354,7 @@ Public Class DSVideoGraph
             ' The array is pinned so the grabber can write into it through a raw address while
             ' the call runs.
             Dim hGCHandle As GCHandle = GCHandle.Alloc(b, GCHandleType.Pinned)
-            Dim pBuffer As Integer = hGCHandle.AddrOfPinnedObject()
+            Dim pBuffer As IntPtr = hGCHandle.AddrOfPinnedObject()
             sampGrabber.GetCurrentBuffer(size, pBuffer)
             hGCHandle.Free()
             Dim myByte As Byte() = b
@@ -384,7 +384,7 @@ Public Class DSVideoGraph
             ' d'éventuels traitements d'images
             Dim b(size + 64000) As Byte
             Dim hGCHandle As GCHandle = GCHandle.Alloc(b, GCHandleType.Pinned)
-            Dim pBuffer As Integer = hGCHandle.AddrOfPinnedObject()
+            Dim pBuffer As IntPtr = hGCHandle.AddrOfPinnedObject()
             sampGrabber.GetCurrentBuffer(size, pBuffer)
 
             Dim w As Integer = VideoInfoHeader.BmiHeader.Width
@@ -394,6 +394,7 @@ Public Class DSVideoGraph
             ' padding term. A negative (top-down) height fails h < 32, so only bottom-up
             ' frames produce a bitmap.
             If ((w And 3) <> 0) Or (w < 32) Or (w > 4096) Or (h < 32) Or (h > 4096) Then
+                hGCHandle.Free()
                 Return Nothing
             End If
             ' Bottom-up rows mean Scan0 starts at the last row in memory and the negative
@@ -413,7 +414,10 @@ Public Class DSVideoGraph
             '   - <Scan0</R> Pointeur sur les données de l'image
             ' Notons que le stride doit être un negatif si le bitmap est retourné 
             ' verticalement 
-            Dim bmp As Bitmap = New Bitmap(w, h, -stride, System.Drawing.Imaging.PixelFormat.Format24bppRgb, New IntPtr(pBuffer))
+            Dim frame As Bitmap = New Bitmap(w, h, -stride, System.Drawing.Imaging.PixelFormat.Format24bppRgb, pBuffer)
+            ' frame only points into b, so it is copied before b is unpinned.
+            Dim bmp As Bitmap = frame.Clone(New Rectangle(0, 0, w, h), frame.PixelFormat)
+            frame.Dispose()
 
             hGCHandle.Free()
             Return bmp
@@ -606,10 +610,11 @@ Public Class DSVideoGraph
                     ' applied is what the pin keeps.
                     If _SelectedCap IsNot Nothing AndAlso _SelectedCap.Height = vidInfo.BmiHeader.Height AndAlso _SelectedCap.Width = vidInfo.BmiHeader.Width AndAlso _SelectedCap.subType.ToString() = mtConfig.subType.ToString() Then
                         ' Frame rates are turned into intervals in 100 ns units: 30 fps gives
-                        ' 10,000,000 / 30 = 333,333. An AvgFrameRate of 0 divides to Infinity,
-                        ' CLng then throws OverflowException, and the whole build ends in the
-                        ' error message.
-                        vidInfo.AvgTimePerFrame = CLng((10000000 / _SelectedCap.AvgFrameRate))
+                        ' 10,000,000 / 30 = 333,333. An AvgFrameRate of 0 (no interval given)
+                        ' keeps the interval the capability lists.
+                        If _SelectedCap.AvgFrameRate > 0 Then
+                            vidInfo.AvgTimePerFrame = CLng((10000000 / _SelectedCap.AvgFrameRate))
+                        End If
                         ' Copy the media structure back
                         Marshal.StructureToPtr(vidInfo, mtConfig.formatPtr, True)
 
@@ -628,6 +633,7 @@ Public Class DSVideoGraph
                     ' Every capability entry gets its own HGlobal block and media type, so
                     ' each pass frees both before the next GetStreamCaps.
                     Marshal.DestroyStructure(ptr, GetType(VideoStreamConfigCaps))
+                    Marshal.FreeHGlobal(ptr)
                     Marshal.DestroyStructure(mtConfig.formatPtr, GetType(VideoInfoHeader))
                     DsUtils.FreeAMMediaType(mtConfig)
                     mtConfig = Nothing
@@ -937,6 +943,7 @@ Public Class DSVideoGraph
 
                 VideoInfoHeader = DirectCast(Marshal.PtrToStructure(mtConfig.formatPtr, GetType(VideoInfoHeader)), VideoInfoHeader)
                 Marshal.DestroyStructure(ptr, GetType(VideoStreamConfigCaps))
+                Marshal.FreeHGlobal(ptr)
                 Marshal.DestroyStructure(mtConfig.formatPtr, GetType(VideoInfoHeader))
                 DsUtils.FreeAMMediaType(mtConfig)
                 mtConfig = Nothing
@@ -944,15 +951,11 @@ Public Class DSVideoGraph
                 scc = Nothing
 
             End If
-            ' Now that the filter has been added to the graph and we have
-            ' rendered its stream, we can release this reference to the filter.
-            Marshal.ReleaseComObject(capFilter)
-
             ' Indicate we're ready for everyone else
             RaiseEvent OnGraphBuilded(Me, True)
 
-            ' The graph holds its own reference to the capture filter by now, so the local
-            ' reference was released above without removing the filter.
+            ' capFilter is the wrapper SourceFilter holds, so it is not released here:
+            ' closeinterfaces releases it with SourceFilter.
             Return True
         Catch ex As Exception
             MessageBox.Show("An unrecoverable error has occurred." + "With error : " + ex.ToString())
@@ -1002,6 +1005,7 @@ Public Class DSVideoGraph
             Selectedcap.Height = vidInfo.BmiHeader.Height
             Selectedcap.Width = vidInfo.BmiHeader.Width
             Selectedcap.subType = AMsubtype.subType
+            DsUtils.FreeAMMediaType(AMsubtype)
 
             ' If no AvgTimePerFrame value was returned then the below expression will cause
             ' a DivByZero exception.  If no FPS value was returned set to 0.
@@ -1166,6 +1170,7 @@ Public Class DSVideoGraph
                     End If
 
                     Marshal.DestroyStructure(ptr, GetType(VideoStreamConfigCaps))
+                    Marshal.FreeHGlobal(ptr)
                     Marshal.DestroyStructure(mtConfig.formatPtr, GetType(VideoInfoHeader))
                     DsUtils.FreeAMMediaType(mtConfig)
                     mtConfig = Nothing
@@ -1238,6 +1243,10 @@ Public Class DSVideoGraph
             If Not ConfigStreamCaps Is Nothing Then
                 Marshal.ReleaseComObject(ConfigStreamCaps)
                 ConfigStreamCaps = Nothing
+            End If
+            If Not capFilter Is Nothing Then
+                Marshal.ReleaseComObject(capFilter)
+                capFilter = Nothing
             End If
         End Try
     End Function
@@ -1425,13 +1434,16 @@ Public Class DSVideoGraph
 
 
             ' Add Capture filter to our graph.
-            FilterGraph.AddFilter(capFilter, "Video Capture")
+            hr = FilterGraph.AddFilter(capFilter, "Video Capture")
             Debug.WriteLine("Add capture filter to our graph : " + DsError.GetErrorText(hr))
             DsError.ThrowExceptionForHR(hr)
             ' Render the preview pin on the video capture filter
             ' Use this method to render a capture stream to a recording sink
             ' Create and add the ASF sink filter to the graph
             pSmartTee = ConfigAsf(CaptureGraphBuilder, FileName)
+            If pSmartTee Is Nothing Then
+                Return False
+            End If
 
             hr = CaptureGraphBuilder.RenderStream(Nothing, Nothing, capFilter, Nothing, pSmartTee)
             Debug.WriteLine("RenderStream : " + DsError.GetErrorText(hr))
@@ -1447,11 +1459,9 @@ Public Class DSVideoGraph
             MessageBox.Show("An unrecoverable error has occurred." + "With error : " + ex.ToString())
             Return False
         Finally
-            ' Only the local references are released. The graph keeps its own references to
-            ' the capture filter and the writer.
-            If Not capFilter Is Nothing Then
-                Marshal.ReleaseComObject(capFilter)
-            End If
+            ' Only the writer's local reference is released: capFilter is the wrapper
+            ' SourceFilter holds, which closeinterfaces releases. The graph keeps its own
+            ' references to the capture filter and the writer.
             If Not pSmartTee Is Nothing Then
                 Marshal.ReleaseComObject(pSmartTee)
             End If
@@ -1460,7 +1470,7 @@ Public Class DSVideoGraph
     ''' <summary>
     ''' SetOutputFileName creates the ASF writer, adds it to the graph and returns it with its
     ''' file sink. The writer is then configured from the fixed profile GUID. Errors are shown
-    ''' and swallowed, and the caller gets pAsfFilter as it stood.
+    ''' and Nothing is returned.
     ''' </summary>
     Private Function ConfigAsf(ByVal capGraph As ICaptureGraphBuilder2, ByVal szOutputFileName As String) As IBaseFilter
         Dim muxFilter As IFileSinkFilter = Nothing
@@ -1478,8 +1488,11 @@ Public Class DSVideoGraph
             Marshal.ThrowExceptionForHR(hr)
         Catch ex As Exception
             MessageBox.Show("An unrecoverable error has occurred." + "With error : " + ex.ToString())
+            Return Nothing
         Finally
-            Marshal.ReleaseComObject(muxFilter)
+            If Not muxFilter Is Nothing Then
+                Marshal.ReleaseComObject(muxFilter)
+            End If
         End Try
         Return pAsfFilter
     End Function
@@ -1511,7 +1524,7 @@ Public Class DSVideoGraph
                     ' Run is attempted up to 10 times and the loop stops at the first call
                     ' that does not throw. A return of S_FALSE, meaning the graph is still
                     ' changing state, counts as success because only negative codes throw. The
-                    ' state is set to Running after the loop either way.
+                    ' state is set to Running only when an attempt succeeded.
                     Dim count As Int32 = 10
                     Do
                         Try
@@ -1525,7 +1538,7 @@ Public Class DSVideoGraph
                         End Try
                         count -= 1
                     Loop While count > 0 AndAlso Not loop1
-                    CurrentState = PlayState.Running
+                    If loop1 Then CurrentState = PlayState.Running
                     Debug.WriteLine(("The currentstate : " + CurrentState.ToString))
 
                 End If
@@ -1638,14 +1651,19 @@ Public Class DSVideoGraph
         End Try
     End Function
     ''' <summary>
-    ''' Creates fresh preview and recording graphs plus the optional filters. Each optional
-    ''' filter whose CLSID cannot be created is only logged, and its field keeps its previous
-    ''' value. In PictureBox mode CapturePictureBox must already be set, because its Handle
-    ''' receives graph notifications.
+    ''' Creates fresh preview and recording graphs plus the optional filters, after
+    ''' closeinterfaces has stopped and released any graphs built before. Each optional filter
+    ''' whose CLSID cannot be created is only logged, and its field stays Nothing. In PictureBox
+    ''' mode CapturePictureBox must already be set, because its Handle receives graph
+    ''' notifications.
     ''' </summary>
     Protected Sub GetInterfaces()
 
         Dim hr As Integer = 0
+
+        If Not GraphBuilder Is Nothing Then
+            closeinterfaces()
+        End If
 
         ' MediaControl, VideoWindow and MediaEventEx are views of this one preview graph.
         ' FilterGraph below is a separate graph used only for recording.
@@ -2153,6 +2171,7 @@ Public Class DSVideoGraph
             propertyPage.Dispose()
 
         End If
+        Return True
     End Function
     ''' <summary>
     ''' DirectCast throws when the filter lacks ISpecifyPropertyPages, which yields False
@@ -2165,7 +2184,6 @@ Public Class DSVideoGraph
 
                 ' videoRendererFilter has priority to Renderer
                 specialPages = DirectCast(videoRendererFilter, ISpecifyPropertyPages)
-                Marshal.ReleaseComObject(specialPages)
                 specialPages = Nothing
                 Return True
 
@@ -2175,7 +2193,6 @@ Public Class DSVideoGraph
 
                     ' videoRendererFilter hasn't been used first to the builgraph function
                     specialPages = DirectCast(Renderer, ISpecifyPropertyPages)
-                    Marshal.ReleaseComObject(specialPages)
                     specialPages = Nothing
                     Return True
 
@@ -2245,7 +2262,6 @@ Public Class DSVideoGraph
                 Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages2)
                 If Not (propertyPage Is Nothing) Then
                     propertyPage.Dispose()
-                    Marshal.ReleaseComObject(specialPages2)
                     specialPages2 = Nothing
                     propertyPage = Nothing
                     Return True
@@ -2318,7 +2334,6 @@ Public Class DSVideoGraph
                 ' Create a new instance of the corresponding PropertyPage class
                 Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages2)
                 If Not (propertyPage Is Nothing) Then
-                    Marshal.ReleaseComObject(specialPages2)
                     specialPages2 = Nothing
                     propertyPage.Dispose()
                     propertyPage = Nothing

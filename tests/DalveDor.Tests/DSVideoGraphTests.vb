@@ -1,5 +1,5 @@
 ' The rules DSVideoGraph holds without DirectShow. The graph jobs themselves (list devices, build,
-' play, grab, record, property pages) need DirectShow and COM, which this machine lacks.
+' play, record, property pages) need DirectShow and COM, which this machine lacks.
 Public Class DSVideoGraphTests
 
     Private Shared Function Cap(ByVal subType As Guid, ByVal avg As Single) As DSVideoGraph.VideoCapabilitiesDef
@@ -44,6 +44,57 @@ Public Class DSVideoGraphTests
         Assert.Empty(states)
         Assert.False(graph.isGraphBuilded)
         Assert.Equal(DSVideoGraph.PlayState.Stopped, graph.State)
+    End Sub
+
+    ' A grabber whose current frame is all grey (200), so the snapshot rules run without a graph.
+    Private Class GreyGrabber
+        Implements DirectShowLib.ISampleGrabber
+        Public Function GetCurrentBuffer(ByRef bufferSize As Integer, buffer As IntPtr) As Integer Implements DirectShowLib.ISampleGrabber.GetCurrentBuffer
+            Runtime.InteropServices.Marshal.Copy(Enumerable.Repeat(CByte(200), bufferSize).ToArray(), 0, buffer, bufferSize)
+            Return 0
+        End Function
+        Public Function SetOneShot(oneShot As Boolean) As Integer Implements DirectShowLib.ISampleGrabber.SetOneShot
+            Return 0
+        End Function
+        Public Function SetMediaType(mt As DirectShowLib.AMMediaType) As Integer Implements DirectShowLib.ISampleGrabber.SetMediaType
+            Return 0
+        End Function
+        Public Function GetConnectedMediaType(mt As DirectShowLib.AMMediaType) As Integer Implements DirectShowLib.ISampleGrabber.GetConnectedMediaType
+            Return 0
+        End Function
+        Public Function SetBufferSamples(bufferThem As Boolean) As Integer Implements DirectShowLib.ISampleGrabber.SetBufferSamples
+            Return 0
+        End Function
+        Public Function SetCallback(callback As DirectShowLib.ISampleGrabberCB, whichMethod As Integer) As Integer Implements DirectShowLib.ISampleGrabber.SetCallback
+            Return 0
+        End Function
+    End Class
+
+    Private Class GreyGraph
+        Inherits DSVideoGraph
+        Public Sub New()
+            MyBase.New("GENIE", DSVideoGraph.WindowType.PictureBox)
+            sampGrabber = New GreyGrabber()
+            VideoInfoHeader = New DirectShowLib.VideoInfoHeader()
+            VideoInfoHeader.BmiHeader.Width = 64
+            VideoInfoHeader.BmiHeader.Height = 32
+            VideoInfoHeader.BmiHeader.ImageSize = 64 * 32 * 3
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub GrabbedFramesKeepTheGrabbersPixels()
+        Dim graph As New GreyGraph()
+        Assert.Equal(CByte(200), graph.GrabAFrame()(0))
+        ' The snapshot (a Bitmap, read late bound: this project has no System.Drawing reference)
+        ' must keep its pixels once the buffer it was grabbed into is collected and reused.
+        Dim snapshot As Object = graph.TakeAPicture3()
+        GC.Collect()
+        Dim reuse As New List(Of Byte())
+        For k As Integer = 1 To 50
+            reuse.Add(Enumerable.Repeat(CByte(7), 64 * 32 * 3 + 64001).ToArray())
+        Next
+        Assert.Equal(&HFFC8C8C8, CInt(snapshot.GetPixel(63, 31).ToArgb()))
     End Sub
 
 End Class
