@@ -167,6 +167,7 @@ Public Class FormCapture
 
         saveFileDialog1.Title = "Choose path of the saved video"
         saveFileDialog1.Filter = "(*.avi)|*.avi"
+        saveFileDialog1.RestoreDirectory = True
 
         ' Cancelling returns before any process starts or any button changes.
         If saveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -212,14 +213,12 @@ Public Class FormCapture
 
     Private Sub RefreshAll()
         ListDevices()
-        ListResolutions(cbxVideoDevices.Text, cbxResolutions)
-        ListResolutions(cbxVideoDevices2.Text, cbxResolutions2)
-
-        ' These run after ListResolutions, whose SelectedIndex change already built a
-        ' resolution-limited rate list for box 1. ListFrameRates then replaces that with the full
-        ' eight rates.
+        ' These run before ListResolutions, whose SelectedIndex change then replaces the full eight
+        ' rates with the list its first resolution allows, in box 1 and box 2.
         ListFrameRates(cbxVideoDevices.Text, cbxFrameRate)
         ListFrameRates(cbxVideoDevices2.Text, cbxFrameRate2)
+        ListResolutions(cbxVideoDevices.Text, cbxResolutions)
+        ListResolutions(cbxVideoDevices2.Text, cbxResolutions2)
     End Sub
 
     Private Sub ListDevices()
@@ -509,11 +508,14 @@ Public Class FormCapture
             lblTime2.Text = String.Format("Elapsed : {0:0#}:{1:0#}:{2:0#}", stopWatch2.Elapsed.Hours, stopWatch2.Elapsed.Minutes, stopWatch2.Elapsed.Seconds)
         End If
 
-        ' Play is disabled only while slot 1 has a process, so HasExited is read only then. It
-        ' resets the buttons when the process ends by itself, for instance when the preview window
-        ' is closed.
+        ' Play is disabled only while slot 1 has a process, so HasExited is read only then. When
+        ' the process ends by itself, for instance when the preview window is closed or a recording
+        ' loses its device, the slot goes through its Stop path and the buttons are reset. A
+        ' recording's writer is dropped first, as its pipe has no reader left.
         If Not btnPlay.Enabled Then
             If ffProcess IsNot Nothing AndAlso ffProcess.HasExited Then
+                myStreamWriter = Nothing
+                btnStop_Click(btnStop, EventArgs.Empty)
                 btnPlay.Enabled = True
                 btnRecord.Enabled = True
                 btnStop.Enabled = False
@@ -523,6 +525,8 @@ Public Class FormCapture
 
         If Not btnPlay2.Enabled Then
             If ffProcess2 IsNot Nothing AndAlso ffProcess2.HasExited Then
+                myStreamWriter2 = Nothing
+                btnStop2_Click(btnStop2, EventArgs.Empty)
                 btnPlay2.Enabled = True
                 btnRecord2.Enabled = True
                 btnStop2.Enabled = False
@@ -565,11 +569,11 @@ Public Class FormCapture
     End Sub
 
     ''' <summary>
-    ''' End does not raise FormClosing, so unlike closing the window, CloseProcess is not run for
-    ''' either slot.
+    ''' Closing the form raises FormClosing, so as when the window is closed, CloseProcess is run
+    ''' for both slots.
     ''' </summary>
     Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
-        End ' End the app
+        Me.Close() ' End the app
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
@@ -678,6 +682,7 @@ Public Class FormCapture
 
         saveFileDialog1.Title = "Choose path of the saved video"
         saveFileDialog1.Filter = "(*.avi)|*.avi"
+        saveFileDialog1.RestoreDirectory = True
 
         If saveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             path = saveFileDialog1.FileName

@@ -206,6 +206,21 @@ Public Class FormCaptureTests
     End Sub
 
     <Fact>
+    Public Sub RecordingThatEndsByItselfFreesTheSlot()
+        Open(Unit4K)
+        File.WriteAllText(unitsFile, "")
+        Answer(Sub() Ctl(Of Button)("btnRecord").PerformClick(), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".avi"))
+        Assert.True(WaitFor(Function() Ctl(Of Button)("btnRecord").Enabled, 5000))
+        Assert.False(WaitFor(Function() Ctl(Of Label)("lblRecording").Text <> "Stopped.", 500))
+        Assert.True(Ctl(Of Button)("btnRefresh").Enabled)
+        ' A preview started next is stopped, not taken for the ended recording.
+        File.WriteAllLines(unitsFile, {Unit4K})
+        Ctl(Of Button)("btnPlay").PerformClick()
+        Ctl(Of Button)("btnStop").PerformClick()
+        Assert.True(Slot(1).WaitForExit(5000))
+    End Sub
+
+    <Fact>
     Public Sub RefreshFindsUnitsPluggedInSince()
         Open(Unit4K)
         File.WriteAllLines(unitsFile, {Unit4K, UnitHD})
@@ -226,9 +241,11 @@ Public Class FormCaptureTests
     End Sub
 
     <Fact>
-    Public Sub ExitMenuEndsTheProgram()
-        File.WriteAllText(unitsFile, "")
+    Public Sub ExitMenuEndsTheProgramAndItsPreview()
+        File.WriteAllLines(unitsFile, {Unit4K})
         Dim program = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TelraRia.exe") & """") With {.UseShellExecute = False})
+        Dim preview As Func(Of Boolean) = Function() Run("xdotool", "search --name ""^Video #1 : Press F key for fullscreen$""") <> ""
+        Dim player As Process = Nothing
         Try
             Dim window = ""
             Assert.True(WaitFor(Function()
@@ -236,14 +253,20 @@ Public Class FormCaptureTests
                                     Return window <> ""
                                 End Function, 20000))
             Threading.Thread.Sleep(1000)
+            Run("xdotool", "mousemove --window " & window & " 291 207 click 1") ' Play
+            Assert.True(WaitFor(preview, 15000))
+            player = Process.GetProcessById(CInt(Run("pgrep", "-P " & program.Id)))
+            Run("xdotool", "windowraise " & window)
             Run("xdotool", "mousemove --window " & window & " 20 12 click 1")
             Threading.Thread.Sleep(500)
             Assert.False(program.HasExited)
             Run("xdotool", "mousemove --window " & window & " 60 39 click 1")
             Assert.True(program.WaitForExit(10000))
             Assert.Equal(0, program.ExitCode)
+            Assert.True(WaitFor(Function() Not preview(), 5000))
         Finally
             If Not program.HasExited Then program.Kill()
+            If player IsNot Nothing AndAlso Not player.HasExited Then player.Kill()
         End Try
     End Sub
 End Class
