@@ -516,10 +516,6 @@ Public Class FormCapture
             If ffProcess IsNot Nothing AndAlso ffProcess.HasExited Then
                 myStreamWriter = Nothing
                 btnStop_Click(btnStop, EventArgs.Empty)
-                btnPlay.Enabled = True
-                btnRecord.Enabled = True
-                btnStop.Enabled = False
-                lblRecording.Text = "Stopped."
             End If
         End If
 
@@ -527,10 +523,6 @@ Public Class FormCapture
             If ffProcess2 IsNot Nothing AndAlso ffProcess2.HasExited Then
                 myStreamWriter2 = Nothing
                 btnStop2_Click(btnStop2, EventArgs.Empty)
-                btnPlay2.Enabled = True
-                btnRecord2.Enabled = True
-                btnStop2.Enabled = False
-                lblRecording2.Text = "Stopped."
             End If
         End If
     End Sub
