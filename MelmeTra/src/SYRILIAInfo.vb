@@ -341,13 +341,10 @@ Partial Public Class SYRILIAInfo
         MyMutex.WaitOne()
         Try
             Dim Retry As Integer
-            Dim Retry_OK As Boolean
             Dim ErrorCode As HIDCommand.ErrorCode
-            Dim TimeToWait As Integer
 
             Try
                 Retry = 0
-                Retry_OK = True
                 ErrorCode = HIDCommand.ErrorCode.HID_PC_EXCEPTION
 
                 If _isConnected = False Then
@@ -393,8 +390,7 @@ Partial Public Class SYRILIAInfo
                 While Retry > 0 AndAlso ErrorCode <> HIDCommand.ErrorCode.HID_ACK AndAlso _isConnected = True
                     ErrorCode = GetUSB3ControllerVersion(USB3ControllerVersion)
                     If ErrorCode <> HIDCommand.ErrorCode.HID_ACK Then
-                        TimeToWait = 50
-                        Time.Wait(TimeToWait)
+                        Time.Wait(50)
                     End If
                     ' An HID_BUSY reply does not use up a retry. The loop keeps polling every 50
                     ' ms for as long as the device answers busy and stays connected.
@@ -420,8 +416,7 @@ Partial Public Class SYRILIAInfo
                 While Retry > 0 AndAlso ErrorCode <> HIDCommand.ErrorCode.HID_ACK AndAlso _isConnected = True
                     ErrorCode = GetVideoProcessorVersion(VideoProcessorVersion)
                     If ErrorCode <> HIDCommand.ErrorCode.HID_ACK Then
-                        TimeToWait = 50
-                        Time.Wait(TimeToWait)
+                        Time.Wait(50)
                     End If
                     If ErrorCode <> HIDCommand.ErrorCode.HID_BUSY Then Retry -= 1
                 End While
@@ -445,8 +440,7 @@ Partial Public Class SYRILIAInfo
                     ' status stays False unless the call sets it.
                     ErrorCode = IsVideoProcessorOK(VideoProcessorIsOK)
                     If ErrorCode <> HIDCommand.ErrorCode.HID_ACK Then
-                        TimeToWait = 50
-                        Time.Wait(TimeToWait)
+                        Time.Wait(50)
                     End If
                     If ErrorCode <> HIDCommand.ErrorCode.HID_BUSY Then Retry -= 1
                 End While
@@ -461,8 +455,7 @@ Partial Public Class SYRILIAInfo
                 While Retry > 0 AndAlso ErrorCode <> HIDCommand.ErrorCode.HID_ACK AndAlso _isConnected = True
                     ErrorCode = GetEDIDVersion(EDIDVersion)
                     If ErrorCode <> HIDCommand.ErrorCode.HID_ACK Then
-                        TimeToWait = 50
-                        Time.Wait(TimeToWait)
+                        Time.Wait(50)
                     End If
                     If ErrorCode <> HIDCommand.ErrorCode.HID_BUSY Then Retry -= 1
                 End While
@@ -570,7 +563,7 @@ Partial Public Class SYRILIAInfo
                         If ErrorCode = HIDCommand.ErrorCode.HID_ACK Then
                             ' The register holds hundredths of a frame per second, for example
                             ' 2997 becomes 29.97.
-                            VideoFormatDetected.FrameRate = CSng(FrameRate / 100.0F)
+                            VideoFormatDetected.FrameRate = FrameRate / 100.0F
                         Else
                             VideoInputDetected = False
                         End If
@@ -602,14 +595,14 @@ Partial Public Class SYRILIAInfo
                         VideoInputDetected = False
                     End If
 
-                    Dim FX4VideoFrameRate As Double = 0
+                    Dim PreciseFrameRate As Double = 0
                     If VideoInputDetected = True Then
                         Retry = 3
                         Retry_OK = False
                         ' Unlike the HID loops, every attempt here uses up a retry, so there are
                         ' at most 3 SPI reads.
                         While (Retry > 0) AndAlso (Retry_OK = False) AndAlso _isConnected = True
-                            Retry_OK = GetFrameRateSPIPrecise(FX3VideoInputRegisters, FX4VideoFrameRate)
+                            Retry_OK = GetFrameRateSPIPrecise(FX3VideoInputRegisters, PreciseFrameRate)
                             If Retry_OK = False Then Time.Wait(50)
                             Retry -= 1
                         End While
@@ -618,7 +611,7 @@ Partial Public Class SYRILIAInfo
                         ' Without a successful SPI read, the frame-rate register is read below,
                         ' unless the line-rate check forces 23.98.
                         If Retry_OK = True Then
-                            VideoFormatDetected.FrameRate = CSng(FX4VideoFrameRate)
+                            VideoFormatDetected.FrameRate = CSng(PreciseFrameRate)
                             FrameRateUncertain = False
                         Else
                             FrameRateUncertain = True
@@ -653,7 +646,7 @@ Partial Public Class SYRILIAInfo
 
                 ' The frame-rate register is the fallback when the SPI rate could not be trusted.
                 If FrameRateUncertain AndAlso GetFrameRateFX3(FrameRate) Then
-                    VideoFormatDetected.FrameRate = CSng(FrameRate / 100.0F)
+                    VideoFormatDetected.FrameRate = FrameRate / 100.0F
                 End If
 
                 ' Locked is part of the change test here, so a lock change alone raises
