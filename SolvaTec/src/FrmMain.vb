@@ -76,7 +76,6 @@ Public Class FrmMain
 
             Else
                 chkTechnologyFluid.Enabled = True
-                Dim index As Integer = 0
                 If SYRILIADeviceInfo IsNot Nothing Then
                     SYRILIADeviceInfo.Terminate()
                     SYRILIADeviceInfo = Nothing

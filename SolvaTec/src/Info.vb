@@ -30,8 +30,6 @@ Public Class Info
     ''' Standard error is not captured.
     ''' </summary>
     Private Function CaptureDos(ByVal Filename As String, Optional ByVal Parms As String = Nothing) As String
-        Dim Returnstr As String
-
         Dim p As New Process
         Dim str As String = Nothing
 
@@ -49,8 +47,7 @@ Public Class Info
             End With
             p.WaitForExit()
 
-            Returnstr = str
-            Return Returnstr
+            Return str
         Catch ex As Exception
             Return Nothing
         Finally
@@ -66,13 +63,12 @@ Public Class Info
         Dim eItem As Windows.Forms.ListViewItem = Nothing
         Dim oCol As New Dictionary(Of String, String)
         Dim str As String = Nothing
-        Dim blocks() As String = Nothing
+        Dim lines() As String = Nothing
         Dim split() As String = Nothing
         Dim nameSplit() As String = Nothing
         Dim version() As String = Nothing
         Dim count As Integer = 0
         Dim index As Integer = 0
-        Dim i As Integer
         Dim needToWarnCustomer As Boolean = False
         Dim USBInterface As Integer
 
@@ -93,12 +89,12 @@ Public Class Info
 
         ' Splitting on CR alone leaves a leading LF on every line after the first. Contains checks
         ' ignore it, but key and value are trimmed at the start for this reason.
-        blocks = str.Split(vbCr)
+        lines = str.Split(vbCr)
 
         ' Every line without the marker sets the x64 path, and the first marker line sets x86 and
         ' stops. DevconPath is therefore always set, because Split returns at least one element.
-        For Each intr In blocks
-            If intr.Contains("X86-based PC") Then
+        For Each line In lines
+            If line.Contains("X86-based PC") Then
                 X86System = True
                 DevconPath = Application.StartupPath & "\devcon\x86\devcon.exe"
                 Exit For
@@ -108,31 +104,31 @@ Public Class Info
         Next
 
 
-        For Each intr In blocks
-            If intr.Contains("Windows 7") Then
+        For Each line In lines
+            If line.Contains("Windows 7") Then
                 Win7OperatingSystem = True
             End If
 
-            If intr.Contains("System Manufacturer") Then
+            If line.Contains("System Manufacturer") Then
                 ' The whole value after the colon is kept; "System Model: Alpha 15" gives
                 ' "Alpha 15". If several lines match, the last one wins.
-                split = intr.Split(New Char() {":"c}, 2)
+                split = line.Split(New Char() {":"c}, 2)
                 ComputerBrand = split(split.Length - 1).Trim()
             End If
 
-            If intr.Contains("System Model") Then
-                split = intr.Split(New Char() {":"c}, 2)
+            If line.Contains("System Model") Then
+                split = line.Split(New Char() {":"c}, 2)
                 ComputerModel = split(split.Length - 1).Trim()
             End If
         Next
 
-        For Each intr In blocks
+        For Each line In lines
             ' Only the first colon separates key from value, so "Key: a:b" gives key "Key" and
             ' value "a:b".
-            Dim sep As Integer = intr.IndexOf(":")
+            Dim sep As Integer = line.IndexOf(":")
             If sep <> -1 Then
-                key = intr.Substring(0, sep).TrimStart()
-                value = intr.Substring(sep + 1).TrimStart()
+                key = line.Substring(0, sep).TrimStart()
+                value = line.Substring(sep + 1).TrimStart()
                 ' Keys holding "[" are the numbered sub-entries of a list and are left out of the
                 ' table.
                 If (key.IndexOf("[") = -1) Then
@@ -343,7 +339,7 @@ Public Class Info
         ShowInfo()
     End Sub
 
-    Private Sub frmmain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Info_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         lblStatus.Text = Nothing
         Me.Text = My.Application.Info.AssemblyName & String.Format(" (Version {0}.{1}.{2})", My.Application.Info.Version.Major, My.Application.Info.Version.Minor, My.Application.Info.Version.Build)
         ' Centers the form on the primary screen. The Double results are rounded to Integer by
@@ -353,7 +349,7 @@ Public Class Info
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
         Me.Close()
     End Sub
-    Private Sub frmmain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub Info_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' A width of -2 makes the last column fill the remaining list width.
         LstInfo.Columns(1).Width = -2
         LstInfoGeneral.Columns(1).Width = -2
@@ -404,21 +400,20 @@ Public Class Info
     ''' </summary>
     Private Sub GetUsbControllerNameAndVersion(ByRef controllers() As String, ByRef versions() As String, ByRef numOfControllers As Integer)
         Dim str As String = Nothing
-        Dim strSplitted As String
         Dim index As Integer = 0
         Dim controller(10) As String
         Dim version(10) As String
-        Dim blocks() As String
+        Dim lines() As String
         Dim parts() As String
 
         Try
             str = CaptureDos(DevconPath, "drivernodes *pci*")
 
-            blocks = str.Split(vbCr)
+            lines = str.Split(vbCr)
 
-            For index = 0 To blocks.Length - 1
-                If blocks(index).Contains("USB 3.0") Then
-                    parts = blocks(index).Split(":")
+            For index = 0 To lines.Length - 1
+                If lines(index).Contains("USB 3.0") Then
+                    parts = lines(index).Split(":")
                     ' Takes the text after the first colon and drops its first character, which is
                     ' the space devcon puts after the colon.
                     controller(numOfControllers) = parts(1).Remove(0, 1)
@@ -426,7 +421,7 @@ Public Class Info
                     ' The driver version is taken as the eighth space-separated token on the
                     ' eighth line after the matching line. This ties the code to devcon's exact
                     ' drivernodes layout.
-                    parts = blocks(index + 8).Split(" ")
+                    parts = lines(index + 8).Split(" ")
                     version(numOfControllers) = parts(7)
                     numOfControllers = numOfControllers + 1
                     index = index + 11
@@ -459,8 +454,6 @@ Public Class Info
     ''' Lists driver nodes for USB devices whose hardware ID contains vid_2997.
     ''' </summary>
     Private Sub GetSyriliaDriversVersion(ByRef str As String)
-        Dim strSplitted As String
-        Dim index As Integer = 0
 
         Try
             str = CaptureDos(DevconPath, "drivernodes *usb\vid_2997*")
@@ -471,8 +464,6 @@ Public Class Info
     End Sub
 
     Private Sub GetProcessors(ByRef str As String)
-        Dim strSplitted As String
-        Dim index As Integer = 0
 
         Try
             str = CaptureDos(DevconPath, "listclass Processor")
