@@ -90,8 +90,8 @@ Public Class DSVideoGraph
     ''' 0x8000 is WM_APP, so graph notifications arrive as message 32769 (WM_APP + 1). Notify
     ''' compares against this value.
     ''' </summary>
-    Dim D As Integer = Convert.ToInt32("0X8000", 16)
-    Public WM_GRAPHNOTIFY As Integer = D + 1
+    Dim WM_APP As Integer = Convert.ToInt32("0X8000", 16)
+    Public WM_GRAPHNOTIFY As Integer = WM_APP + 1
     Dim UseAnalyzerFilterValue As Boolean = False
     Public Property UseAnalyzerFilter() As Boolean
         Get
@@ -270,8 +270,7 @@ Public Class DSVideoGraph
     ''' </summary>
     Public Sub New(ByVal name As String, ByRef CaptureBox As PictureBox)
         _OutputType = WindowType.PictureBox
-        Dim outputForm As IntPtr
-        Handle = outputForm
+        Handle = IntPtr.Zero
         CapturePictureBox = CaptureBox
         _SelectedCap = Nothing
         _VideoCapabilities = Nothing
@@ -357,8 +356,7 @@ Public Class DSVideoGraph
             Dim pBuffer As IntPtr = hGCHandle.AddrOfPinnedObject()
             sampGrabber.GetCurrentBuffer(size, pBuffer)
             hGCHandle.Free()
-            Dim myByte As Byte() = b
-            Return myByte
+            Return b
         Else
             MsgBox("Error samplegrabber is not supported yet in separated windows!")
             Return Nothing
@@ -578,7 +576,6 @@ Public Class DSVideoGraph
 
                     Dim mtConfig As AMMediaType = Nothing
                     Dim vidInfo As VideoInfoHeader = Nothing
-                    Dim p As Object = scc
 
                     ' Get the capabilities structure
                     hr = ConfigStreamCaps.GetStreamCaps(i, mtConfig, ptr)
@@ -703,19 +700,19 @@ Public Class DSVideoGraph
                     ' Renderer.
                     If _SelectedCap.subType = MediaSubType.YUY2 Then
 
-                        Dim pinInputdec As IPin = Nothing
+                        Dim pinAnalyzerOutput As IPin = Nothing
 
-                        hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinInputdec)
+                        hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinAnalyzerOutput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
-                        Dim pinOutputDec As IPin = Nothing
+                        Dim pinDecompressorInput As IPin = Nothing
 
-                        hr = CaptureGraphBuilder.FindPin(AVIDecompressorFilter, PinDirection.Input, Nothing, Nothing, False, 0, pinOutputDec)
+                        hr = CaptureGraphBuilder.FindPin(AVIDecompressorFilter, PinDirection.Input, Nothing, Nothing, False, 0, pinDecompressorInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
 
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(pinInputdec, pinOutputDec)
+                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinDecompressorInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
 
@@ -728,14 +725,14 @@ Public Class DSVideoGraph
                         hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinAnalyzerOutput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
-                        Dim pinOutput As IPin = Nothing
+                        Dim pinRendererInput As IPin = Nothing
 
 
-                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinOutput)
+                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinRendererInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinOutput)
+                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinRendererInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         hr = GraphBuilder.Render(PinInput)
@@ -753,14 +750,14 @@ Public Class DSVideoGraph
                     If _SelectedCap.subType = MediaSubType.NV12 Or _SelectedCap.subType = MediaSubType.YV12 Or _SelectedCap.subType = MediaSubType.I420 Then
 
 
-                        Dim pinOutput As IPin = Nothing
+                        Dim pinRendererInput As IPin = Nothing
 
 
-                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinOutput)
+                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinRendererInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(Me.PinInput, pinOutput)
+                        hr = GraphBuilder.Connect(Me.PinInput, pinRendererInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         hr = GraphBuilder.Render(PinInput)
@@ -856,19 +853,19 @@ Public Class DSVideoGraph
                     DsError.ThrowExceptionForHR(hr)
                     If _SelectedCap.subType = MediaSubType.YUY2 Then
 
-                        Dim pinInputdec As IPin = Nothing
+                        Dim pinAnalyzerOutput As IPin = Nothing
 
-                        hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinInputdec)
+                        hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinAnalyzerOutput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
-                        Dim pinOutputDec As IPin = Nothing
+                        Dim pinDecompressorInput As IPin = Nothing
 
-                        hr = CaptureGraphBuilder.FindPin(AVIDecompressorFilter, PinDirection.Input, Nothing, Nothing, False, 0, pinOutputDec)
+                        hr = CaptureGraphBuilder.FindPin(AVIDecompressorFilter, PinDirection.Input, Nothing, Nothing, False, 0, pinDecompressorInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
 
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(pinInputdec, pinOutputDec)
+                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinDecompressorInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
 
@@ -882,14 +879,14 @@ Public Class DSVideoGraph
                         hr = CaptureGraphBuilder.FindPin(baseSYRILIAFlt, PinDirection.Output, Nothing, Nothing, False, 0, pinAnalyzerOutput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
-                        Dim pinOutput As IPin = Nothing
+                        Dim pinRendererInput As IPin = Nothing
 
 
-                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinOutput)
+                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinRendererInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinOutput)
+                        hr = GraphBuilder.Connect(pinAnalyzerOutput, pinRendererInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         hr = GraphBuilder.Render(PinInput)
@@ -901,14 +898,14 @@ Public Class DSVideoGraph
                     If _SelectedCap.subType = MediaSubType.NV12 Or _SelectedCap.subType = MediaSubType.YV12 Or _SelectedCap.subType = MediaSubType.I420 Then
 
 
-                        Dim pinOutput As IPin = Nothing
+                        Dim pinRendererInput As IPin = Nothing
 
 
-                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinOutput)
+                        hr = CaptureGraphBuilder.FindPin(RendererDirectDraw, PinDirection.Input, Nothing, Nothing, False, 0, pinRendererInput)
                         Debug.WriteLine("FindPin of Syrilia analyser to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         ' Add the Analyzer filter to the graph
-                        hr = GraphBuilder.Connect(Me.PinInput, pinOutput)
+                        hr = GraphBuilder.Connect(Me.PinInput, pinRendererInput)
                         Debug.WriteLine("Connect to Syrilia Analyzer to our graph : " + DsError.GetErrorText(hr))
                         DsError.ThrowExceptionForHR(hr)
                         hr = GraphBuilder.Render(PinInput)
@@ -931,8 +928,6 @@ Public Class DSVideoGraph
                 Dim ptr As IntPtr = Marshal.AllocHGlobal((Marshal.SizeOf(scc)))
 
                 Dim mtConfig As AMMediaType = Nothing
-                Dim vidInfo As VideoInfoHeader = Nothing
-                Dim p As Object = scc
 
                 ' Get the current format
                 hr = ConfigStreamCaps.GetFormat(mtConfig)
@@ -947,7 +942,6 @@ Public Class DSVideoGraph
                 Marshal.DestroyStructure(mtConfig.formatPtr, GetType(VideoInfoHeader))
                 DsUtils.FreeAMMediaType(mtConfig)
                 mtConfig = Nothing
-                vidInfo = Nothing
                 scc = Nothing
 
             End If
@@ -969,8 +963,7 @@ Public Class DSVideoGraph
     ''' </summary>
     Public Function GetFormat() As VideoCapabilitiesDef
         Dim hr As Integer = 0
-        Dim Selectedcap As VideoCapabilitiesDef = Nothing
-        Dim currentI As Integer = 0
+        Dim currentCap As VideoCapabilitiesDef = Nothing
 
         Try
 
@@ -981,8 +974,6 @@ Public Class DSVideoGraph
             End If
 
             ConfigStreamCaps = DirectCast(PinInput, IAMStreamConfig)
-            Dim iCount As Integer = 0
-            Dim iSize As Integer = 0
 
 
             If ConfigStreamCaps Is Nothing Then
@@ -1001,10 +992,10 @@ Public Class DSVideoGraph
             Debug.WriteLine("Get Format: " + vidInfo.BmiHeader.Width.ToString() + "x" + vidInfo.BmiHeader.Height.ToString())
             Debug.WriteLine("Get Format size: " + vidInfo.BmiHeader.ImageSize.ToString())
 
-            Selectedcap = New VideoCapabilitiesDef()
-            Selectedcap.Height = vidInfo.BmiHeader.Height
-            Selectedcap.Width = vidInfo.BmiHeader.Width
-            Selectedcap.subType = AMsubtype.subType
+            currentCap = New VideoCapabilitiesDef()
+            currentCap.Height = vidInfo.BmiHeader.Height
+            currentCap.Width = vidInfo.BmiHeader.Width
+            currentCap.subType = AMsubtype.subType
             DsUtils.FreeAMMediaType(AMsubtype)
 
             ' If no AvgTimePerFrame value was returned then the below expression will cause
@@ -1012,11 +1003,11 @@ Public Class DSVideoGraph
             If vidInfo.AvgTimePerFrame > 0 Then
                 ' Example: an AvgTimePerFrame of 333,333 gives 30.0 fps, and 166,667 gives
                 ' 60.0 fps after rounding to two decimals.
-                Selectedcap.AvgFrameRate = CSng(Math.Round((10000000 / vidInfo.AvgTimePerFrame), 2))
+                currentCap.AvgFrameRate = CSng(Math.Round((10000000 / vidInfo.AvgTimePerFrame), 2))
             Else
-                Selectedcap.AvgFrameRate = 0
+                currentCap.AvgFrameRate = 0
             End If
-            Return Selectedcap
+            Return currentCap
 
         Catch ex As Exception
             MessageBox.Show("An unrecoverable error has occurred." + "With error : " + ex.ToString())
@@ -1032,7 +1023,7 @@ Public Class DSVideoGraph
     Public Function GetFilterCapabilities(ByVal FilterName As String) As VideoCapabilitiesDef()
         Dim hr As Integer = 0
         Dim capFilter As IBaseFilter = Nothing
-        Dim Selectedcap As VideoCapabilitiesDef() = Nothing
+        Dim capabilities As VideoCapabilitiesDef() = Nothing
         Dim currentI As Integer = 0
 
         Try
@@ -1087,7 +1078,6 @@ Public Class DSVideoGraph
 
                     Dim mtConfig As AMMediaType = Nothing
                     Dim vidInfo As VideoInfoHeader = Nothing
-                    Dim p As Object = scc
 
                     ' Get the capabilities structure
                     hr = ConfigStreamCaps.GetStreamCaps(i, mtConfig, ptr)
@@ -1131,13 +1121,13 @@ Public Class DSVideoGraph
                     If vidInfo.BmiHeader.Height > 0 AndAlso vidInfo.BmiHeader.Width > 0 Then
 
                         ' Add an extra position in the array for the next entry.
-                        ReDim Preserve Selectedcap(currentI)
+                        ReDim Preserve capabilities(currentI)
                         ' The array grows by one element per accepted entry, so indexes stay
                         ' contiguous even when entries are skipped.
-                        Selectedcap(currentI) = New VideoCapabilitiesDef()
-                        Selectedcap(currentI).Height = vidInfo.BmiHeader.Height
-                        Selectedcap(currentI).Width = vidInfo.BmiHeader.Width
-                        Selectedcap(currentI).subType = mtConfig.subType
+                        capabilities(currentI) = New VideoCapabilitiesDef()
+                        capabilities(currentI).Height = vidInfo.BmiHeader.Height
+                        capabilities(currentI).Width = vidInfo.BmiHeader.Width
+                        capabilities(currentI).subType = mtConfig.subType
 
                         ' If no MinFrameInterval value was returned then the below expression will cause
                         ' a DivByZero exception.  If no FPS value was returned set to 0.
@@ -1145,24 +1135,24 @@ Public Class DSVideoGraph
                             ' The shortest interval gives the highest rate: a MinFrameInterval
                             ' of 166,667 maps to 10,000,000 / 166,667 = 60.0 fps as
                             ' MaxFrameRate. A zero interval leaves the rate at 0.
-                            Selectedcap(currentI).MaxFrameRate = CSng(Math.Round((10000000 / scc.MinFrameInterval), 2))
+                            capabilities(currentI).MaxFrameRate = CSng(Math.Round((10000000 / scc.MinFrameInterval), 2))
                         Else
-                            Selectedcap(currentI).MaxFrameRate = 0
+                            capabilities(currentI).MaxFrameRate = 0
                         End If
                         If scc.MaxFrameInterval > 0 Then
                             ' The longest interval gives the lowest rate: a MaxFrameInterval
                             ' of 10,000,000 maps to 1.0 fps as MinFrameRate.
-                            Selectedcap(currentI).MinFrameRate = CSng(Math.Round((10000000 / scc.MaxFrameInterval), 2))
+                            capabilities(currentI).MinFrameRate = CSng(Math.Round((10000000 / scc.MaxFrameInterval), 2))
                         Else
-                            Selectedcap(currentI).MinFrameRate = 0
+                            capabilities(currentI).MinFrameRate = 0
                         End If
 
 
                         If vidInfo.AvgTimePerFrame > 0 Then
-                            Selectedcap(currentI).AvgFrameRate = CSng(Math.Round((10000000 / vidInfo.AvgTimePerFrame), 2))
+                            capabilities(currentI).AvgFrameRate = CSng(Math.Round((10000000 / vidInfo.AvgTimePerFrame), 2))
 
                         Else
-                            Selectedcap(currentI).AvgFrameRate = 0
+                            capabilities(currentI).AvgFrameRate = 0
 
                         End If
 
@@ -1180,7 +1170,7 @@ Public Class DSVideoGraph
             End If
 
             Debug.WriteLine("Count = " + iCount.ToString() + " Size = " + iSize.ToString())
-            Return Selectedcap
+            Return capabilities
 
         Catch ex As Exception
             MessageBox.Show("An unrecoverable error has occurred." + "With error : " + ex.ToString())
@@ -1259,7 +1249,6 @@ Public Class DSVideoGraph
         Dim hr As SYRILIAInterfaceModule.HRESULT = SYRILIAInterfaceModule.HRESULT.S_FALSE
         Try
             Dim FrameRate As Int64 = 0
-            Dim Formatrate As Int64 = 0
             PixelFormat.FrameRate = 0
             PixelFormat.Height = 0
             PixelFormat.Width = 0
@@ -1379,10 +1368,7 @@ Public Class DSVideoGraph
     ''' </summary>
     Public Overridable Function GetVideoResolution(ByRef PixelFormat As VideoFormat) As Boolean
 
-        Dim hr As SYRILIAInterfaceModule.HRESULT = SYRILIAInterfaceModule.HRESULT.S_FALSE
         Try
-            Dim FrameRate As Int64 = 0
-            Dim Formatrate As Int64 = 0
             PixelFormat.FrameRate = 0
             PixelFormat.Height = 0
             PixelFormat.Width = 0
@@ -1407,7 +1393,7 @@ Public Class DSVideoGraph
 
         Dim hr As Integer = 0
         Dim capFilter As IBaseFilter = Nothing
-        Dim pSmartTee As IBaseFilter = Nothing
+        Dim pAsfWriter As IBaseFilter = Nothing
 
         Try
             GetInterfaces()
@@ -1440,12 +1426,12 @@ Public Class DSVideoGraph
             ' Render the preview pin on the video capture filter
             ' Use this method to render a capture stream to a recording sink
             ' Create and add the ASF sink filter to the graph
-            pSmartTee = ConfigAsf(CaptureGraphBuilder, FileName)
-            If pSmartTee Is Nothing Then
+            pAsfWriter = ConfigAsf(CaptureGraphBuilder, FileName)
+            If pAsfWriter Is Nothing Then
                 Return False
             End If
 
-            hr = CaptureGraphBuilder.RenderStream(Nothing, Nothing, capFilter, Nothing, pSmartTee)
+            hr = CaptureGraphBuilder.RenderStream(Nothing, Nothing, capFilter, Nothing, pAsfWriter)
             Debug.WriteLine("RenderStream : " + DsError.GetErrorText(hr))
             DsError.ThrowExceptionForHR(hr)
 
@@ -1462,8 +1448,8 @@ Public Class DSVideoGraph
             ' Only the writer's local reference is released: capFilter is the wrapper
             ' SourceFilter holds, which closeinterfaces releases. The graph keeps its own
             ' references to the capture filter and the writer.
-            If Not pSmartTee Is Nothing Then
-                Marshal.ReleaseComObject(pSmartTee)
+            If Not pAsfWriter Is Nothing Then
+                Marshal.ReleaseComObject(pAsfWriter)
             End If
         End Try
     End Function
@@ -1482,8 +1468,8 @@ Public Class DSVideoGraph
 
             Marshal.ThrowExceptionForHR(hr)
             Dim ConfigAsfWriter As IConfigAsfWriter = CType(pAsfFilter, IConfigAsfWriter)
-            Dim Guid As New Guid(&H6E2A6955UI, &H81DFUS, &H4943US, &HBA, &H50, &H68, &HA9, &H86, &HA7, &H8, &HF6)
-            hr = ConfigAsfWriter.ConfigureFilterUsingProfileGuid(Guid)
+            Dim profileGuid As New Guid(&H6E2A6955UI, &H81DFUS, &H4943US, &HBA, &H50, &H68, &HA9, &H86, &HA7, &H8, &HF6)
+            hr = ConfigAsfWriter.ConfigureFilterUsingProfileGuid(profileGuid)
             Debug.WriteLine("ConfigureFilterUsingProfileGuid : " + DsError.GetErrorText(hr))
             Marshal.ThrowExceptionForHR(hr)
         Catch ex As Exception
@@ -1520,7 +1506,7 @@ Public Class DSVideoGraph
                     ' every start, and any earlier entry is disposed first so that only one
                     ' stays registered.
                     rot = New DsROTEntry(GraphBuilder)
-                    Dim loop1 As Boolean = False
+                    Dim started As Boolean = False
                     ' Run is attempted up to 10 times and the loop stops at the first call
                     ' that does not throw. A return of S_FALSE, meaning the graph is still
                     ' changing state, counts as success because only negative codes throw. The
@@ -1531,14 +1517,14 @@ Public Class DSVideoGraph
                             hr = MediaControl.Run
                             Debug.WriteLine(("Start capturing video data : " + DsError.GetErrorText(hr)))
                             DsError.ThrowExceptionForHR(hr)
-                            loop1 = True
+                            started = True
                         Catch ex As Exception
                             Debug.WriteLine(("Start capturing video data exception: " + ex.Message))
-                            loop1 = False
+                            started = False
                         End Try
                         count -= 1
-                    Loop While count > 0 AndAlso Not loop1
-                    If loop1 Then CurrentState = PlayState.Running
+                    Loop While count > 0 AndAlso Not started
+                    If started Then CurrentState = PlayState.Running
                     Debug.WriteLine(("The currentstate : " + CurrentState.ToString))
 
                 End If
@@ -1769,10 +1755,10 @@ Public Class DSVideoGraph
                 Throw New System.ApplicationException("No video capture device was detected.\r\n\r\n" + "This sample requires a video capture device, such as a USB WebCam,\r\n" + "to be installed and working properly.  The sample will now close.")
             End If
 
-            Dim loop1 As Boolean = False
+            Dim found As Boolean = False
             ' And evaluates both sides, so Next runs once more after a match before the loop
             ' exits.
-            Do While devices.[Next](moniker.Length, moniker, IntPtr.Zero) = 0 And Not loop1
+            Do While devices.[Next](moniker.Length, moniker, IntPtr.Zero) = 0 And Not found
                 ' Get a reference to the interface.
                 Dim interfaceId As Guid = GetType(IBaseFilter).GUID
                 Dim objid As Object = Nothing
@@ -1783,7 +1769,6 @@ Public Class DSVideoGraph
                 If Not propBag Is Nothing Then
                     Dim v As Object = ""
 
-                    Dim n As String = ""
                     hr = propBag.Read("FriendlyName", v, Nothing)
                     If (hr <> 0) Then
                         Debug.WriteLine(("Error in getting filter name : " + DsError.GetErrorText(hr)))
@@ -1801,12 +1786,12 @@ Public Class DSVideoGraph
                         CLSID = New Guid(CStr(v))
                         Try
                             moniker(0).BindToObject(Nothing, Nothing, interfaceId, source)
-                            loop1 = True
+                            found = True
                         Catch ex As Exception
                             Debug.WriteLine(("Error in BindToObject : " + DsError.GetErrorText(hr)))
-                            loop1 = False
+                            found = False
                         End Try
-                        If loop1 Then
+                        If found Then
                             SourceFilter = DirectCast(source, IBaseFilter)
                         End If
                     End If
@@ -1863,8 +1848,8 @@ Public Class DSVideoGraph
                 Throw New System.ApplicationException("No video capture device was detected.\r\n\r\n" + "This sample requires a video capture device, such as a USB WebCam,\r\n" + "to be installed and working properly.  The sample will now close.")
             End If
 
-            Dim loop1 As Boolean = False
-            Do While devices.[Next](moniker.Length, moniker, IntPtr.Zero) = 0 And Not loop1
+            Dim found As Boolean = False
+            Do While devices.[Next](moniker.Length, moniker, IntPtr.Zero) = 0 And Not found
                 ' Get a reference to the interface.
                 Dim interfaceId As Guid = GetType(IBaseFilter).GUID
                 Dim objid As Object = Nothing
@@ -1875,7 +1860,6 @@ Public Class DSVideoGraph
                 If Not propBag Is Nothing Then
                     Dim v As Object = ""
 
-                    Dim n As String = ""
                     hr = propBag.Read("FriendlyName", v, Nothing)
                     If (hr <> 0) Then
                         Debug.WriteLine(("Error in getting filter name : " + DsError.GetErrorText(hr)))
@@ -1884,10 +1868,10 @@ Public Class DSVideoGraph
 
                         Try
                             moniker(0).BindToObject(Nothing, Nothing, interfaceId, source)
-                            loop1 = True
+                            found = True
                         Catch ex As Exception
                             Debug.WriteLine(("Error in BindToObject : " + DsError.GetErrorText(hr)))
-                            loop1 = False
+                            found = False
                         End Try
 
                     End If
@@ -2244,14 +2228,12 @@ Public Class DSVideoGraph
     ''' </summary>
     Public Function isSourceHasPropertyPage() As Boolean
         Try
-            Dim specialPages As ISpecifyPropertyPages = Nothing
-
             Dim propertyPageTitle As String = ""
 
 
             If Not SourceFilter Is Nothing Then
 
-                Dim specialPages2 As ISpecifyPropertyPages = DirectCast(SourceFilter, ISpecifyPropertyPages)
+                Dim specialPages As ISpecifyPropertyPages = DirectCast(SourceFilter, ISpecifyPropertyPages)
 
 
                 ' Get the title of the property page of the filter to use
@@ -2259,10 +2241,10 @@ Public Class DSVideoGraph
 
 
                 ' Create a new instance of the corresponding PropertyPage class
-                Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages2)
+                Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages)
                 If Not (propertyPage Is Nothing) Then
                     propertyPage.Dispose()
-                    specialPages2 = Nothing
+                    specialPages = Nothing
                     propertyPage = Nothing
                     Return True
                 End If
@@ -2317,14 +2299,12 @@ Public Class DSVideoGraph
     ''' </summary>
     Public Function isPinHasPropertyPage() As Boolean
         Try
-            Dim specialPages As ISpecifyPropertyPages = Nothing
-
             Dim propertyPageTitle As String = ""
 
 
             If Not PinInput Is Nothing Then
 
-                Dim specialPages2 As ISpecifyPropertyPages = DirectCast(PinInput, ISpecifyPropertyPages)
+                Dim specialPages As ISpecifyPropertyPages = DirectCast(PinInput, ISpecifyPropertyPages)
 
 
                 ' Get the title of the property page of the filter to use
@@ -2332,9 +2312,9 @@ Public Class DSVideoGraph
 
 
                 ' Create a new instance of the corresponding PropertyPage class
-                Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages2)
+                Dim propertyPage As PropertyPage = New PropertyPage(propertyPageTitle, specialPages)
                 If Not (propertyPage Is Nothing) Then
-                    specialPages2 = Nothing
+                    specialPages = Nothing
                     propertyPage.Dispose()
                     propertyPage = Nothing
                     Return True
