@@ -490,12 +490,6 @@ Public Class FormCapture
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        Dim ffplayProcess() As Process
-        Dim ffmpegProcess() As Process
-
-        ffplayProcess = Process.GetProcessesByName("ffplay")
-        ffmpegProcess = Process.GetProcessesByName("ffmpeg")
-
         If stopWatch.IsRunning Then
             lblRecording.Text = "Recording..."
             ' Elapsed.Hours runs 0 to 23, so the display wraps after a day: 25 hours shows
