@@ -512,7 +512,6 @@ Public Class SYRILIADVI_2_USB3
         Dim memberIndex As Integer
         Dim DeviceManagement As New DeviceManagement
         Dim Hid As New Hid
-        Dim OutputReportBuffer() As Byte = Nothing
 
         DeviceFound = 0
 
@@ -522,7 +521,6 @@ Public Class SYRILIADVI_2_USB3
         Dim ProductIDCypress As Integer = Integer.Parse("00FA", NumberStyles.AllowHexSpecifier)
         Dim VendorIDNIGENI As Integer = Integer.Parse("2997", NumberStyles.AllowHexSpecifier)
         Dim ProductIDDextera As Integer = Integer.Parse("0001", NumberStyles.AllowHexSpecifier)
-        Dim ProductIDDalmevel As Integer = Integer.Parse("0001", NumberStyles.AllowHexSpecifier)
         Dim ProductIDDextera4k As Integer = Integer.Parse("0004", NumberStyles.AllowHexSpecifier)
 
         Try
@@ -753,7 +751,7 @@ Public Class SYRILIADVI_2_USB3
             Return True
         End If
 
-        RaiseEvent OnSYRILIAActionReport(Me, "Firmware Download Error = " & CType(ErrorCode, CyUSB.FX3_FWDWNLOAD_ERROR_CODE).ToString)
+        RaiseEvent OnSYRILIAActionReport(Me, "Firmware Download Error = " & ErrorCode.ToString)
         Return False
 
     End Function
@@ -1007,17 +1005,16 @@ Public Class SYRILIADVI_2_USB3
             Dim BinaryStream As IO.BinaryWriter
             BinaryStream = New IO.BinaryWriter(File.Open(Filename, IO.FileMode.Create), System.Text.Encoding.Default)
             Dim ReadData(58) As Byte
-            Dim ImageLen As Integer
             Dim ImageLenProcessed As UInt64
             Dim StartAddress As UInt64
             Dim ReadLen As Integer
             Dim TotalLen As Long = CType(SPILocation.Size, Long)
 
             Try
-                StartAddress = CType(SPILocation.FirstAddressActive, UInt64)
+                StartAddress = SPILocation.FirstAddressActive
                 ImageLenProcessed = 0
                 If SPILocation.Dextination = HIDCommand.SPILocationDesc.FPGA Then
-                    StartAddress += 256
+                    StartAddress += HIDCommand.FPGA_HEADER_SIZE
                 End If
                 Do
                     Application.DoEvents()
@@ -1025,7 +1022,7 @@ Public Class SYRILIADVI_2_USB3
                     ' The dump reads at most 59 bytes per request, the size of ReadData. The last
                     ' request is clamped to what remains: a 1000-byte location takes 16 reads of
                     ' 59 (944 bytes) and one of 56.
-                    ReadLen = 59 ' 2 byte CRC, byte idx....
+                    ReadLen = HIDCommand.MAX_SPI_READ ' 2 byte CRC, byte idx....
                     ' SaveAs always reads the full SPILocation.Size bytes, whatever the length of
                     ' the stored image.
                     If ((ImageLenProcessed + ReadLen) > SPILocation.Size) Then
@@ -1033,14 +1030,14 @@ Public Class SYRILIADVI_2_USB3
                     End If
 
                     If (ReadLen > 0) Then
-                        Dim Error2Code As HIDCommand.ErrorCode = HIDCommand.ErrorCode.HID_NO_RESPONSE_OR_INVALID
+                        Dim ErrorCode As HIDCommand.ErrorCode = HIDCommand.ErrorCode.HID_NO_RESPONSE_OR_INVALID
                         ' BUSY is retried at once with no delay. Any other code except ACK ends
                         ' the dump with False, and the partial file stays on disk.
-                        Do While (Error2Code <> HIDCommand.ErrorCode.HID_ACK)
-                            Error2Code = ReadSPIEEPROM(StartAddress, CType(ReadLen, Byte), ReadData)
-                            If (Error2Code <> HIDCommand.ErrorCode.HID_ACK) AndAlso _
-                                (Error2Code <> HIDCommand.ErrorCode.HID_BUSY) Then
-                                MessageBoxHIDErrorCode(Error2Code)
+                        Do While (ErrorCode <> HIDCommand.ErrorCode.HID_ACK)
+                            ErrorCode = ReadSPIEEPROM(StartAddress, CType(ReadLen, Byte), ReadData)
+                            If (ErrorCode <> HIDCommand.ErrorCode.HID_ACK) AndAlso _
+                                (ErrorCode <> HIDCommand.ErrorCode.HID_BUSY) Then
+                                MessageBoxHIDErrorCode(ErrorCode)
                                 Return False
                             End If
                         Loop
@@ -1157,8 +1154,8 @@ Public Class SYRILIADVI_2_USB3
             Dim size As Long = fi.Length + HIDCommand.FPGA_HEADER_SIZE
             ' Sectors to erase are that size rounded up to 64 KiB. A 200,000-byte file takes 200,256
             ' bytes: 3 whole sectors (196,608 bytes) plus a 3,648-byte remainder, so 4 sectors.
-            Dim sectorToErase As Integer = CType(size \ 65536, Integer)
-            If ((size Mod 65536) > 0) Then
+            Dim sectorToErase As Integer = CType(size \ HIDCommand.SPI_SECTOR_SIZE, Integer)
+            If ((size Mod HIDCommand.SPI_SECTOR_SIZE) > 0) Then
                 sectorToErase += 1
             End If
             ' Bit 0 of USB controller register 4 is set before the FPGA area is erased. The
@@ -1224,16 +1221,14 @@ Public Class SYRILIADVI_2_USB3
             Dim StartAddress As UInt64
             Dim ImageLenProcessed As UInt64
             Dim ReadLen As Integer
-            Dim ret As Boolean
             Dim [Error] As Boolean
-            Dim MinBufferLen As Integer
             Try
                 Dim FileInfo As System.IO.FileInfo = New System.IO.FileInfo(Filename)
                 ImageLen = FileInfo.Length
                 StartAddress = SPILocation.FirstAddressActive
                 ImageLenProcessed = 0
                 If SPILocation.Dextination = HIDCommand.SPILocationDesc.FPGA Then
-                    StartAddress += 256
+                    StartAddress += HIDCommand.FPGA_HEADER_SIZE
                 End If
 
                 ' Files larger than the location are refused before any read is made.
@@ -1249,17 +1244,17 @@ Public Class SYRILIADVI_2_USB3
                     ReadLen = 0
                     ' Verification compares the file with flash in 59-byte chunks. Only the
                     ' ReadLen bytes returned for this chunk are compared.
-                    ReadLen = BinaryStream.Read(KeepData, 0, 59)
+                    ReadLen = BinaryStream.Read(KeepData, 0, HIDCommand.MAX_SPI_READ)
 
                     If (ReadLen > 0) Then
-                        Dim Error2Code As HIDCommand.ErrorCode = HIDCommand.ErrorCode.HID_NO_RESPONSE_OR_INVALID
-                        Do While (Error2Code <> HIDCommand.ErrorCode.HID_ACK)
+                        Dim ErrorCode As HIDCommand.ErrorCode = HIDCommand.ErrorCode.HID_NO_RESPONSE_OR_INVALID
+                        Do While (ErrorCode <> HIDCommand.ErrorCode.HID_ACK)
                             ' The device is asked for as many bytes as the file chunk holds, so
                             ' the last chunk can be shorter than 59.
-                            Error2Code = ReadSPIEEPROM(StartAddress, CType(ReadLen, Byte), ReadData)
-                            If (Error2Code <> HIDCommand.ErrorCode.HID_ACK) AndAlso _
-                                (Error2Code <> HIDCommand.ErrorCode.HID_BUSY) Then
-                                MessageBoxHIDErrorCode(Error2Code)
+                            ErrorCode = ReadSPIEEPROM(StartAddress, CType(ReadLen, Byte), ReadData)
+                            If (ErrorCode <> HIDCommand.ErrorCode.HID_ACK) AndAlso _
+                                (ErrorCode <> HIDCommand.ErrorCode.HID_BUSY) Then
+                                MessageBoxHIDErrorCode(ErrorCode)
                                 Return False
                             End If
                         Loop
@@ -1377,7 +1372,7 @@ Public Class SYRILIADVI_2_USB3
                     End If
                 Loop
                 'FPGA image stored at next sector.....
-                StartAddress += 256
+                StartAddress += HIDCommand.FPGA_HEADER_SIZE
             End If
             Try
                 Dim ReadLen As Integer
@@ -1390,7 +1385,7 @@ Public Class SYRILIADVI_2_USB3
                     ReadLen = 0
                     ' The file is written in 56-byte chunks. A 1000-byte file takes 17 full chunks
                     ' (952 bytes) and one final chunk of 48.
-                    ReadLen = BinaryStream.Read(ReadData, 0, 56)
+                    ReadLen = BinaryStream.Read(ReadData, 0, HIDCommand.MAX_SPI_WRITE)
 
                     If ((ReadLen > 0) AndAlso (ReadData IsNot Nothing) AndAlso (ReadData.Length > 0)) Then
                         ' Only the last chunk can be short. The buffer is trimmed so that
@@ -1657,8 +1652,7 @@ Public Class SYRILIADVI_2_USB3
 
     Public Function SetFPGARegister(ByVal Control As Byte, ByVal Register As Byte, ByVal Value As Byte) As HIDCommand.ErrorCode
         Try
-            Dim Data As Byte() = New Byte() {Value}
-            Dim Command As Byte() = CommandBuilder.BuildWriteFPGA(Control, Register, Data)
+            Dim Command As Byte() = CommandBuilder.BuildWriteFPGA(Control, Register, New Byte() {Value})
             If (Command Is Nothing) Then
                 Return HIDCommand.ErrorCode.HID_PC_EXCEPTION
             End If
@@ -1772,7 +1766,7 @@ Public Class SYRILIADVI_2_USB3
                 ' byte, so LineRate is in 1/256 units. Integer part 3000 and fraction byte 128
                 ' give 768,128.
                 tmp = CType(CULng(LineRate) << 8, Double)
-                LineRate = CType(tmp + val, Double)
+                LineRate = tmp + val
             Else
                 LineRate = 0
                 Return False
@@ -2171,7 +2165,6 @@ Public Class SYRILIADVI_2_USB3
 #Region "  Read and Write to the Device  "
     Private Function SendReports(ByVal ReportByte() As Byte) As Boolean
         Try
-            Dim bytesWritten As Integer
             Dim BytesToCopy As Integer
             Dim byte_index As Integer
             Dim s As String
@@ -2240,7 +2233,6 @@ Public Class SYRILIADVI_2_USB3
         Answer = Nothing
         Try
 
-            Dim success As Boolean
             ' If the device has been lost, a full search runs before each read. That can raise
             ' OnDeviceConnected again.
             If Not myDeviceDetected Then myDeviceDetected = FindTheHid()
@@ -2437,8 +2429,7 @@ Public Class SYRILIADVI_2_USB3
         Else
             Return ErrorCode
         End If
-        ErrorCode = SetFX3Register(4, Register)
-        Return ErrorCode
+        Return SetFX3Register(4, Register)
     End Function
 
     Public Function GetHMDIRxMapAddress(ByVal map As HIDCommand.HDMIRxMap) As Byte
