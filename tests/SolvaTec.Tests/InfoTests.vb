@@ -62,9 +62,15 @@ Public Class InfoTests
         SetUnits(Unit)
         Dim info As SolvaTec.Info = GetInfo()
         OnUi(Sub() info.btnCopy.PerformClick())
-        Dim xclip As New Process With {.StartInfo = New ProcessStartInfo("xclip", "-o -selection clipboard") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
-        xclip.Start()
-        Dim text As String = xclip.StandardOutput.ReadToEnd()
+        ' Mono may send the new owner to the X server only when its loop next runs: ask again until it answers.
+        Dim text As String = ""
+        For i As Integer = 1 To 50
+            Dim xclip As New Process With {.StartInfo = New ProcessStartInfo("xclip", "-o -selection clipboard") With {.UseShellExecute = False, .RedirectStandardOutput = True}}
+            xclip.Start()
+            text = xclip.StandardOutput.ReadToEnd()
+            If text <> "" Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
         Assert.StartsWith("---------------------- GENERAL INFORMATION ----------------------" & vbCr & "Date : ", text)
         Assert.Contains(vbCr & "Product :      4K2USB3" & vbCr, text)
         Assert.Contains(vbCr & "Host Name :      " & Environment.MachineName.ToUpper() & vbCr, text)
